@@ -25,6 +25,11 @@ Namespace Island
         Me.A = A
     End Sub
 
+    Public Sub New(ByVal X As Integer, ByVal V As Integer)
+        Me.X = X
+        Me.V = V
+    End Sub
+
     Public Sub New(ByRef BR As IO.BinaryReader)
         X = BR.ReadInt32
         V = BR.ReadInt32

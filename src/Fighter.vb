@@ -21,6 +21,7 @@ Namespace Island
     Public Auxiliary As Int32
     Public OnGoodTeam As Boolean
     Public SkillList(7) As Skills
+    Public Const SkillsSize As Int32 = 8
 
     ''' <summary>
     ''' The ArchivalWrite layout must match the ArchivalRead branch of the BinaryReader constructor

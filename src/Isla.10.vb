@@ -4,9 +4,6 @@ Partial Public Class Isla
     Inherits System.Windows.Forms.Form
 
 
-    Const HRATIONRECOVER As Integer = 200
-    Const MRATIONRECOVER As Integer = 1200
-    Const PRATIONRECOVER As Integer = 5000
     Private Sub GetMapMusic()
         ' For a MapID outside every range, such as 99 or anything above 145, both the music and
         ' CurrentSite are left as they were.

@@ -20,10 +20,6 @@ Partial Public Class Isla
 
 #Region " Battle Variables "
 
-    Private Const NUMEVENTS As Integer = 256
-
-    Private Const ATKANIMLENGTH As Integer = 12
-    Private Const CRITICALLENGTH As Integer = 20
 
 #End Region
 

@@ -9,12 +9,6 @@ Partial Public Class Isla
 
     'Const
 
-    Const RUNPROMPTSPEED As Integer = 15 << 1               'Basically, this speed means that it will take
-    'make a TOTAL of 30 GAME REFRESHES or game_cycles
-    'for the char to move ONE REAL PIXEL in each direction
-    Const NUMEVENTS As Integer = 256                        'NUMEVENTS has to DIVIDE EVENTSIZE
-    Const ATKANIMLENGTH As Integer = 12
-    Const CRITICALLENGTH As Integer = 20
 
     'The openscreen 1.5 music
 

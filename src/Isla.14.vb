@@ -4,10 +4,6 @@ Namespace Island
 Partial Public Class Isla
     Inherits System.Windows.Forms.Form
 
-    Const TILESY As Integer = 27
-    Const NUMEVENTS As Integer = 256
-
-    Private Property Occupants As TileBasisFormat.MapCursorSet
 
 #Region " Events "
 
@@ -341,8 +337,9 @@ Partial Public Class Isla
         Dim ByteCount As Integer = 0
         Dim ByteLength As Integer
 
+        Dim Bytes As Byte() = BitArrayToByteArray
         For I32% = 0 To BA.Length - 1
-            If BA(I32%) Then BitArrayToByteArray(ByteCount) = BitArrayToByteArray(ByteCount) Or Convert.ToByte(1 << ByteLength)
+            If BA(I32%) Then Bytes(ByteCount) = Bytes(ByteCount) Or Convert.ToByte(1 << ByteLength)
             ByteLength += 1
             If ByteLength = 8 Then
                 ByteCount += 1

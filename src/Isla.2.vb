@@ -4,21 +4,6 @@ Namespace Island
 Partial Public Class Isla
     Inherits System.Windows.Forms.Form
 
-    Private Property Occupants As TileBasisFormat.MapCursorSet
-
-    Private Property Battlers As FighterArray
-    Private NABrsh As SolidBrush, NASelBrsh As SolidBrush, ImptBrsh As SolidBrush
-
-    Private WindowOne As Color
-    Private WindowTwo As Color
-
-
-    ''' <summary>
-    ''' FIRSTENEMYIDNUM and LASTENEMYIDNUM are the first and last enemy record numbers in
-    ''' charinfo.dat.
-    ''' </summary>
-    Private Const TILESY As Integer = 27, RUNPROMPTSPEED As Integer = 30, FIRSTENEMYIDNUM As Integer = 15, LASTENEMYIDNUM As Integer = 37
-    Private Const ATKANIMLENGTH As Integer = 12, SKLANIMLENGTH As Integer = 100, CRITICALLENGTH As Integer = 20
 
     Private Sub LoadBattlerInfos()
 
@@ -81,7 +66,7 @@ Partial Public Class Isla
     ''' DirKeys must hold at least four entries, ordered Left, Up, Right, Down. Any other key reads
     ''' as False and is ignored on set.
     ''' </summary>
-    Private Property DirecKeys(ByVal K As Keys) As Boolean
+    Default Friend Property DirecKeys(ByVal K As Keys) As Boolean
         Get
             If K = Keys.Left Then Return DirKeys(0)
             If K = Keys.Up Then Return DirKeys(1)
@@ -101,7 +86,7 @@ Partial Public Class Isla
     ''' Direction flags 1, 2, 4 and 8 map to the same four slots as the arrow keys. Any other value
     ''' reads as False.
     ''' </summary>
-    Private Property DirecKeys(ByVal F As TileBasisFormat.Direction) As Boolean
+    Default Friend Property DirecKeys(ByVal F As TileBasisFormat.Direction) As Boolean
         Get
             If F = 1 Then Return DirKeys(0)
             If F = 2 Then Return DirKeys(1)
@@ -545,7 +530,7 @@ Partial Public Class Isla
                         Boombox.PlayQuickWave(Application.StartupPath & "\Thip.wav")
                     End If
                 ElseIf ek = Keys.Right OrElse ek = Keys.Enter OrElse ek = Keys.Space Then
-                    Me.ItemToUse = Mystuff.Item(MnSelIndex + Invoffset).Item
+                    Me.ItemToUse = Mystuff(MnSelIndex + Invoffset).Item
                     Boombox.PlayQuickWave(Application.StartupPath & "\Button 2.wav")
                 ElseIf ek = Keys.Back Then
                     AttackSelMenu = -1

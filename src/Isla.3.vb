@@ -10,23 +10,6 @@ Partial Public Class Isla
 
 #Region " Form and Object Declarations "
 
-    Private Property Occupants As MapCursorSet
-
-    ''' <summary>
-    ''' The screen is a 35 by 27 grid of 16-pixel tiles, so FULLWIDTH is 560, FULLHEIGHT is 432 and
-    ''' HALFWIDTH is 280.
-    ''' </summary>
-    Private Const TILESY As Integer = 26 + 1
-    Private Const FULLWIDTH As Integer = 35 * 16
-    Private Const FULLHEIGHT As Integer = 27 * 16
-    Private Const HALFWIDTH As Integer = 35 * 8
-    Private Const HRATIONRECOVER As Integer = 200 'Recover for 1/4th of an item's ration before warnings come up
-    Private Const BRATIONRECOVER As Integer = 500 'Bed ration recovery
-    Private Const FIRSTENEMYIDNUM As Integer = 15
-    Private Const LASTENEMYIDNUM As Integer = 37
-    Private Const ATKANIMLENGTH As Integer = 12
-    Private Const SKLANIMLENGTH As Integer = 100
-    Private Const CRITICALLENGTH As Integer = 10 * 2
 
     Dim a As Integer
     Dim f As Double

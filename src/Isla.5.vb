@@ -8,14 +8,6 @@ Partial Public Class Isla
 
 
 
-    ''' <summary>
-    ''' Panel layout assumes a client area of 560 by 432. HALFWIDTH splits it into the left menu and
-    ''' the right detail panel.
-    ''' </summary>
-    Const FULLWIDTH As Integer = 560
-    Const FULLHEIGHT As Integer = 432
-    Const HALFWIDTH As Integer = 280
-    Const ATKANIMLENGTH As Integer = 12
 
 
     Private Sub GoToItemScreen()

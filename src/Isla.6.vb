@@ -4,17 +4,6 @@ Imports System.Windows.Forms.Application
 
 Namespace Island
 Partial Public Class Isla : Inherits System.Windows.Forms.Form
-    Private Const FULLWIDTH As Integer = 280 * 2
-    ''' <summary>
-    ''' Integer division, giving 280.
-    ''' </summary>
-    Private Const HALFWIDTH As Integer = 280 * 2 \ 2 'Do not alter!
-    ''' <summary>
-    ''' BaseAnimation checks fixed frames 11, 8, 6, 5 and 2. The Salgador weapons build their arc
-    ''' only on frame 11, so a length under 12 would leave k unset when frames 10 to 5 use it.
-    ''' </summary>
-    Private Const ATKANIMLENGTH As Integer = 12 'Used to determine the length of all attack animations. Must be at least 12 frames long.
-    Private Const CRITICALLENGTH As Integer = 20 'Used to determine the length of all crit animations. 
     Private Sub DrawSkillMenu()
         DrawStylizedBox(0, 0, 90, 4 * 15 + 60)
         GFX.DrawString("Attack", Font, DfltBrsh, 15, 10)

@@ -7,23 +7,10 @@ Partial Public Class Isla
     Inherits System.Windows.Forms.Form
     '******************************Constants Section*********************************
     'Nonlocation constants
-    Private Const RUNPROMPTSPEED As Integer = 120
-    Private Const HRATIONRECOVER As Integer = 6
-    Private Const FIRSTENEMYIDNUM As Integer = 8
-    Private Const CRITICALLENGTH As Integer = 64
-    Private Const SKLANIMLENGTH As Integer = 80
-    Private Const ATKANIMLENGTH As Integer = 32 '24 Used earlier with screen graphics
     Private Const ATKNEXTOFFSET As Integer = 128 'Turned monstects into a list of rectangles a long 
     Private Const NOMININTERVAL As Integer = 64
     Private Const ANIMATEDTILETAKEDOWNS As Integer = 12
     Private Const BACKGROUNDMUSICSPEED As Integer = 7168
-    Private Const NUMEVENTS As Integer = 64 'Exceeds mapstack size and Sysbytes size
-
-    'Location constants
-    Private Const LASTENEMYIDNUM As Integer = 62 'right on NUMEVENTS - 2
-    Private Const FULLWIDTH As Integer = 554
-    Private Const FULLHEIGHT As Integer = 426
-    Private Const HALFWIDTH As Integer = 276
 
     'Control flexibility constants
     Private Const FASTPLAYERDELAY As Integer = 13
@@ -60,7 +47,7 @@ Partial Public Class Isla
             If Battlers.PickFighter(J) IsNot Nothing Then
                 ' The hero sprite's source column is (IDNumber − 1) × 128, taking a 16×24 cell, so
                 ' IDNumber 3 reads from x 256.
-                GFX.DrawImage(Sprites, Battlers.Mystats(J), Battlers.Yof(J), _
+                GFX.DrawImage(Sprites, Battlers.Xof(J), Battlers.Yof(J), _
                  New Rectangle((Battlers.PickFighter(J).IDNumber - 1) << 7, 0, _
                                16, 24), GraphicsUnit.Pixel)
                 ' Rows step by 15 px: slot 1 sits at y 367 and slot 4 at y 412.
@@ -68,11 +55,11 @@ Partial Public Class Isla
                 GFX.DrawString(Battlers.PickFighter(J).HP.ToString & "/" & _
                  Battlers.PickFighter(J).MaxHP.ToString, Me.Font, DfltBrsh, HALFWIDTH + 124, 352 + 15 * J)
                 If Battlers.HasJustLeveled(J) Then
-                    'A square around (Battlers.Mystats(J), Battlers.Yof(J)), 66px wide, 24 tall.
-                    GFX.FillRectangle(SkyBrush, Battlers.Mystats(J) - 16, Battlers.Yof(J) - 24, 66, 24)
-                    GFX.FillRectangle(MetallicBrush, Battlers.Mystats(J) - 10, Battlers.Yof(J) - 18, 54, ATKANIMLENGTH)
+                    'A square around (Battlers.Xof(J), Battlers.Yof(J)), 66px wide, 24 tall.
+                    GFX.FillRectangle(SkyBrush, Battlers.Xof(J) - 16, Battlers.Yof(J) - 24, 66, 24)
+                    GFX.FillRectangle(MetallicBrush, Battlers.Xof(J) - 10, Battlers.Yof(J) - 18, 54, ATKANIMLENGTH)
                     GFX.DrawString("Level " & Battlers.PickFighter(J).Level.ToString, Me.Font, _
-                     ImptBrsh, Battlers.Mystats(J) - 10, Battlers.Yof(J) - 18)
+                     ImptBrsh, Battlers.Xof(J) - 10, Battlers.Yof(J) - 18)
                 End If
             End If
         Next J
@@ -142,7 +129,7 @@ Partial Public Class Isla
                 'What was formerly Mystats path without herodamage matrix.
                 For Selector = 1 To 4
                     If Battlers.PickFighter(Selector) IsNot Nothing Then
-                        GFX.DrawImage(Sprites, Battlers.Mystats(Selector), _
+                        GFX.DrawImage(Sprites, Battlers.Xof(Selector), _
                          Battlers.Yof(Selector), _
                          New Rectangle((Battlers.PickFighter(Selector).IDNumber - 1) << 7, _
                                        0, 16, 24), GraphicsUnit.Pixel)
@@ -152,14 +139,14 @@ Partial Public Class Isla
                          Battlers.PickFighter(Selector).MaxHP.ToString, Me.Font, _
                          DfltBrsh, HALFWIDTH + 124, 352 + 15 * Selector)
                         If Battlers.HasJustLeveled(Selector) Then
-                            'A square around (Battlers.Mystats(Selector), Battlers.Yof(Selector)),
+                            'A square around (Battlers.Xof(Selector), Battlers.Yof(Selector)),
                             '66px wide, 24 tall.
-                            GFX.FillRectangle(SkyBrush, Battlers.Mystats(Selector) - 16, _
+                            GFX.FillRectangle(SkyBrush, Battlers.Xof(Selector) - 16, _
                              Battlers.Yof(Selector) - 24, 66, 24)
-                            GFX.FillRectangle(MetallicBrush, Battlers.Mystats(Selector) - 10, _
+                            GFX.FillRectangle(MetallicBrush, Battlers.Xof(Selector) - 10, _
                              Battlers.Yof(Selector) - 18, 54, ATKANIMLENGTH)
                             GFX.DrawString("Level " & Battlers.PickFighter(Selector).Level.ToString, _
-                             Me.Font, ImptBrsh, Battlers.Mystats(Selector) - 10, _
+                             Me.Font, ImptBrsh, Battlers.Xof(Selector) - 10, _
                              Battlers.Yof(Selector) - 18)
                         End If
                     End If
@@ -230,10 +217,10 @@ Partial Public Class Isla
         If Cur > 4 Then
             ' Slots above 4 are monsters, measured from their Monstrects entry, and IDNumber 8
             ' maps to Monstrects(0). Heroes use a fixed offset.
-            Return (Battlers.Mystats(Cur) + (Monstrects(Battlers.PickFighter(Cur).IDNumber - _
+            Return (Battlers.Xof(Cur) + (Monstrects(Battlers.PickFighter(Cur).IDNumber - _
              FIRSTENEMYIDNUM).Width >> 1))
         Else
-            Return (Battlers.Mystats(Cur) + 8)
+            Return (Battlers.Xof(Cur) + 8)
         End If
     End Function
     Private Function MidpointY(ByVal Cur As Integer) As Integer
@@ -249,8 +236,8 @@ Partial Public Class Isla
      Handles Occupants.Collision
         'Found this awkward logic in KeyIn() as well...
         'Possibly this can be factored out, calling from both places
-        Dim Collidee As TileBasisFormat.MapCursor = Occupants.Cursors(e.CollideeIndex, False)
-        Dim Collider As TileBasisFormat.MapCursor = Occupants.Cursors(e.ColliderIndex, False)
+        Dim Collidee As TileBasisFormat.MapCursor = Occupants(e.CollideeIndex, False)
+        Dim Collider As TileBasisFormat.MapCursor = Occupants(e.ColliderIndex, False)
         ' Cursor Data ranges decide what a meeting is: 64 to 255 is talk, 32 to LASTENEMYIDNUM is
         ' a chest, and above 255 is a battle. Data below 4 marks the player's cursor. Since 64 to
         ' 255 is tested first, the NUMEVENTS branch only ever sees values above 255.
@@ -705,13 +692,13 @@ Partial Public Class Isla
         If MyMode = Dispmode.BattleScreen OrElse MyMode = Dispmode.WinBattle OrElse MyMode = Dispmode.LoseBattle Then
             ' Splash text appears only in the battle modes, 16 px below the fighter, and lasts 120
             ' counts.
-            SetNextSplashText(e.Change.ToString, RUNPROMPTSPEED, Battlers.Mystats(e.Index), Battlers.Yof(e.Index) + 16)
+            SetNextSplashText(e.Change.ToString, RUNPROMPTSPEED, Battlers.Xof(e.Index), Battlers.Yof(e.Index) + 16)
         End If
     End Sub
 
     Private Sub Battlers_DodgedAttack(ByVal sender As Object, ByVal e As Island.IndexedEventArgs) _
      Handles Battlers.DodgedAttack
-        SetNextSplashText("Miss", RUNPROMPTSPEED, Battlers.Mystats(e.Index), Battlers.Yof(e.Index) + 16)
+        SetNextSplashText("Miss", RUNPROMPTSPEED, Battlers.Xof(e.Index), Battlers.Yof(e.Index) + 16)
     End Sub
 
     Private Sub Battlers_LevelUp(ByVal sender As Object, ByVal e As Island.IndexedEventArgs) _

@@ -4,15 +4,6 @@ Namespace Island
 Partial Public Class Isla
     Inherits Form
 
-    ''' <summary>
-    ''' TILESX and TILESY hold the same 35 by 27 size that AGameMapWasLoaded passes as literals for
-    ''' the full-size maps. Changing one does not change the other.
-    ''' </summary>
-    Private Const TILESX As Integer = 35
-    Private Const TILESY As Integer = 27
-    Private Const RUNPROMPTSPEED As Integer = 30
-    Private Const ATKANIMLENGTH As Integer = 12
-    Private Const CRITICALLENGTH As Integer = 20
 
 #Region "Battlers_Event"
 

@@ -3,12 +3,6 @@ Imports Microsoft.DirectX.AudioVideoPlayback
 Namespace Island
 Partial Public Class Isla
     Inherits System.Windows.Forms.Form
-    Private Const HALFWIDTH As Integer = 280
-    Private Const HALFHEIGHT As Integer = 216
-    Private Const HRATIONRECOVER As Integer = 200
-    Private Const NUMEVENTS As Integer = 256
-    Private Const ATKANIMLENGTH As Integer = 12
-    Private Const CRITICALLENGTH As Integer = 20
 
     ''' <summary>
     ''' Fills battle slots 1 to 10 for BattleNumber, orders turns and opens the battle screen. Slots

@@ -11,17 +11,6 @@ Namespace Island
 Partial Public Class Isla
     Inherits System.Windows.Forms.Form
 
-    Private Defmatrix As ColorMatrix
-    Private Blockmatrix As ColorMatrix
-    Private Quickmatrix As ColorMatrix
-    Private SkyBrush As LinearGradientBrush
-
-    Private Const FULLWIDTH As Integer = 560
-    Private Const FULLHEIGHT As Integer = 432
-    Private Const HRATIONRECOVER As Integer = 200
-    Private Const RUNPROMPTSPEED As Integer = 30
-
-    Private Property Battlers As FighterArray
 
 
     Private Sub ShopMenu()

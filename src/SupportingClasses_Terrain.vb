@@ -21,6 +21,21 @@ Public Enum Dispmode
     FilenamePrompt
 End Enum
 
+' Rows of the item menu
+Public Enum MnSelStates
+    Inventory
+    Skills
+    Status
+    Configure
+    Objective
+    [Exit]
+End Enum
+
+' Slots of Figh
+Public Enum FighterID
+    LeviPath
+End Enum
+
 Public Enum ElementAttack
     Fire
     Ice

@@ -30,6 +30,7 @@ Partial Public Class MapCharacter
         MyBase.New(StartX, StartY, Boundary)
         MyPic = Pic
         MyPicFormat = PicFormat
+        MyPicFrWidth = PicFrameWidth
     End Sub
 
     ''Numbers of frames or values needed to be skipped to get to where you need to be.

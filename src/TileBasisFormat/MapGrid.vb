@@ -47,6 +47,12 @@ Public Class MapGrid
             mTiles(Col, Row).Data = Value
         End Set
     End Property
+    Public Function At(ByVal X As Integer, ByVal Y As Integer) As Short
+        Return TileData(X, Y)
+    End Function
+    Public Function Obstacle(ByVal Cursor As MapCursor) As Short
+        Return TileData(Cursor.XLocation, Cursor.YLocation)
+    End Function
     Public Indicator As MapCursor
     Friend Curspen As Pen
     ''' <summary>

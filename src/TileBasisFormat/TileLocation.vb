@@ -6,7 +6,6 @@ Namespace Island.TileBasisFormat
     Public Structure TileLocation
         Friend TX, TY As Integer
         Public Sub New(ByVal X As Integer, ByVal Y As Integer)
-            MyBase.New()
             TX = X
             TY = Y
         End Sub
