@@ -83,22 +83,22 @@ Partial Public Class Isla
     End Property
 
     ''' <summary>
-    ''' Direction flags 1, 2, 4 and 8 map to the same four slots as the arrow keys. Any other value
-    ''' reads as False.
+    ''' The directions Left, Up, Right and Down map to the same four slots as the arrow keys. Any
+    ''' other value reads as False.
     ''' </summary>
     Default Friend Property DirecKeys(ByVal F As TileBasisFormat.Direction) As Boolean
         Get
-            If F = 1 Then Return DirKeys(0)
-            If F = 2 Then Return DirKeys(1)
-            If F = 4 Then Return DirKeys(2)
-            If F = 8 Then Return DirKeys(3)
+            If F = 0 Then Return DirKeys(0)
+            If F = 1 Then Return DirKeys(1)
+            If F = 2 Then Return DirKeys(2)
+            If F = 3 Then Return DirKeys(3)
             Return False
         End Get
         Set(ByVal value As Boolean)
-            If F = 1 Then DirKeys(0) = value
-            If F = 2 Then DirKeys(1) = value
-            If F = 4 Then DirKeys(2) = value
-            If F = 8 Then DirKeys(3) = value
+            If F = 0 Then DirKeys(0) = value
+            If F = 1 Then DirKeys(1) = value
+            If F = 2 Then DirKeys(2) = value
+            If F = 3 Then DirKeys(3) = value
         End Set
     End Property
 
@@ -169,7 +169,7 @@ Partial Public Class Isla
         If Walk <> 0 OrElse Run <> 0 Then Exit Sub
 
         Dim Move As TileBasisFormat.Direction = TileBasisFormat.TileLocation.DirectionFromKeyCode(ek)
-        If Move = 0 Then
+        If Move = TileBasisFormat.Direction.No_Direction Then
             If ek = Keys.Return Then '//Enter
                 ProgressCaption()
                 GFX.FillRectangle(Darkener, ClientRectangle)
