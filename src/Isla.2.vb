@@ -296,9 +296,9 @@ Partial Public Class Isla
             If RightPanelActive = True Then
                 If ItemWindowRightPanel = 0 Then
                     If ItemToUse <> Nothing Then
+                        ' UseItem takes the one unit it uses from the inventory.
                         UseItem(ItemToUse, Figh(MnSelIndex))
-                        ' One unit of the item is removed from the inventory after it is applied.
-                        Mystuff.Remove(New InvItemSlot(ItemToUse, 1)) : ItemToUse = Nothing : MnSelIndex = SubMnSelIndex
+                        ItemToUse = Nothing : MnSelIndex = SubMnSelIndex
                         Boombox.PlayQuickWave(Application.StartupPath & "\Power Up 1.wav")
                     Else
 
@@ -322,11 +322,9 @@ Partial Public Class Isla
                 End If
             End If
         ElseIf ek = Keys.Left OrElse ek = Keys.Back Then
-            If RightPanelActive = True AndAlso ItemWindowRightPanel = 0 Then
-                If ItemToUse <> Nothing Then
-                    ItemToUse = Nothing : MnSelIndex = SubMnSelIndex
-                    Boombox.PlayQuickWave(Application.StartupPath & "\bootstep.wav")
-                End If
+            If RightPanelActive = True AndAlso ItemWindowRightPanel = 0 AndAlso ItemToUse <> Nothing Then
+                ItemToUse = Nothing : MnSelIndex = SubMnSelIndex
+                Boombox.PlayQuickWave(Application.StartupPath & "\bootstep.wav")
             ElseIf RightPanelActive = True Then
                 RightPanelActive = False : MnSelIndex = ItemWindowRightPanel
                 Boombox.PlayQuickWave(Application.StartupPath & "\bootstep.wav")

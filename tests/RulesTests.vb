@@ -54,6 +54,18 @@ Public Class InventoryTests
         Stuff.Add(New InvItemSlot(InvItemTypes.H_Ration, 200))
         Assert.Equal(255, Stuff.Count(InvItemTypes.H_Ration))
     End Sub
+
+    <Fact>
+    Public Sub AFullInventoryTakesNoNewKind()
+        Dim Stuff As New Inventory
+        For I As Integer = 0 To Inventory.SLOTCOUNTEX
+            Stuff(I) = New InvItemSlot(InvItemTypes.Venom, 1)
+        Next
+        Stuff.Add(New InvItemSlot(InvItemTypes.H_Ration, 1))
+        Assert.Equal(0, Stuff.Count(InvItemTypes.H_Ration))
+        Stuff.Add(New InvItemSlot(InvItemTypes.Venom, 1))
+        Assert.Equal(2, Stuff.Count(InvItemTypes.Venom))
+    End Sub
 End Class
 
 Public Class FighterTests
@@ -127,5 +139,16 @@ Public Class FighterArrayTests
         Arr.PickFighter(2) = Nothing
         F.MissMe()
         Assert.Equal(3, Seen.Count)
+    End Sub
+End Class
+
+Public Class PriceTests
+    <Fact>
+    Public Sub ListedItemsCostTheirPriceAndOthersNothing()
+        Using G As New Game
+            Assert.Equal(250, G.Invoke("GetItemUnivCost", InvItemTypes.H_Ration))
+            Assert.Equal(0, G.Invoke("GetItemUnivCost", InvItemTypes.Gaselier_Dam_Key))
+            Assert.Equal(0, G.Invoke("GetItemUnivCost", InvItemTypes.NoItem))
+        End Using
     End Sub
 End Class
