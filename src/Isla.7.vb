@@ -108,6 +108,7 @@ Partial Public Class Isla
             Close()
         Else
             GFX.FillRectangle(Darkener, ClientRectangle)
+            DefeatFramesPassed += 1
         End If
     End Sub
 #End Region

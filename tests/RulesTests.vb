@@ -152,3 +152,25 @@ Public Class PriceTests
         End Using
     End Sub
 End Class
+
+Public Class CriticalTests
+    <Fact>
+    Public Sub AboutOneHitInEightIsCriticalAndHitsHarder()
+        Dim R As New Random(3)
+        Dim A As Fighter = FighterTests.NewFighter(100, 5)
+        Dim Crits, Hits As Integer
+        For I As Integer = 1 To 800
+            Dim T As Fighter = FighterTests.NewFighter(1000, 1)
+            Dim WasCritical As Boolean = False
+            AddHandler T.CriticalHit, Sub() WasCritical = True
+            A.AttackFighter(T, R, 1, 1)
+            If WasCritical Then
+                Crits += 1
+                Assert.InRange(1000 - T.HP, 2, 34)
+            Else
+                Assert.InRange(1000 - T.HP, 1, 19)
+            End If
+        Next
+        Assert.InRange(Crits, 60, 150)
+    End Sub
+End Class
