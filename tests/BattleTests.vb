@@ -36,7 +36,7 @@ Public Class BattleTests
             Assert.Equal(15, Arr.PickFighter(5).IDNumber)
             Assert.Equal(15, Arr.PickFighter(6).IDNumber)
             Dim Monster As MapCursor = G("FightingWith")
-            Fight(G, Dispmode.WinBattle, Keys.Up, Keys.Enter, Keys.Enter)
+            Fight(G, Dispmode.WinBattle, Keys.Enter)
             Assert.Equal(16, G("AccumExp"))
             Assert.Equal(30, G("AccumGold"))
             Assert.Equal(530, Hero.Auxiliary)
