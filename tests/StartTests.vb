@@ -128,6 +128,13 @@ Public Class MapChangeTests
             Assert.Equal(8, G("MapID"))
             Assert.True(G.Hero.At(33, 10))
             Assert.True(CType(G("Occupants"), MapCursorSet).Contains(G.Hero))
+            G("IsNight") = True
+            G.Place(26, 33, 5)
+            G.StepHero(Keys.Right)
+            G.Tick(30)
+            Assert.Equal(43, G("MapID"))
+            Assert.EndsWith("Sumrain.mid", CStr(G("Mapmusic")))
+            Assert.NotEqual(Color.FromArgb(112, 160, 96), CType(G("MapPic"), Bitmap).GetPixel(80, 80))
         End Using
     End Sub
 End Class
