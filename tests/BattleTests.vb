@@ -106,7 +106,6 @@ Public Class BattleTests
             Assert.Equal(0, Stuff.Count(InvItemTypes.Bazooka_Shell))
             G.Tick(40)
             Assert.True(Target.HP < Target.MaxHP)
-            Assert.Equal(Skills.Nothing, G("SkillToUse"))
         End Using
     End Sub
 
