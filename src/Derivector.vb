@@ -26,8 +26,7 @@ Namespace Island
     End Sub
 
     Public Sub New(ByVal X As Integer, ByVal V As Integer)
-        Me.X = X
-        Me.V = V
+        Me.New(X, V, 0)
     End Sub
 
     Public Sub New(ByRef BR As IO.BinaryReader)

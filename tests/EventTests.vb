@@ -1,17 +1,9 @@
 Public Class EventTests
-    ' Steps onto the exit at (X, Y) of map MapID, heading D, and waits out the fade.
-    Private Shared Sub Arrive(ByVal G As Game, ByVal MapID As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal D As Keys)
-        G.Place(MapID, X, Y)
-        G.StepHero(D)
-        Assert.Equal(Dispmode.FadeToNextMap, G.Mode)
-        G.Tick(29)
-    End Sub
-
     <Fact>
     Public Sub TheVillageSceneRunsOnArrivalAndGathersTheParty()
         Using G As New Game
             G.StartPlaying()
-            Arrive(G, 15, 14, 8, Keys.Right)
+            G.Arrive(15, 14, 8, Keys.Right)
             Assert.Equal(16, G("MapID"))
             Assert.Equal(2, G("ActiveEvent"))
             G.RunEvent()
@@ -21,7 +13,7 @@ Public Class EventTests
             Assert.Equal(InvItemTypes.Tacet_15, Figh(1).Weapon)
             Assert.Equal(1, CType(G("Mystuff"), Inventory).Count(InvItemTypes.Iron_Salgador))
             Assert.True(G.Hero.At(8, 8))
-            Arrive(G, 15, 14, 8, Keys.Right)
+            G.Arrive(15, 14, 8, Keys.Right)
             Assert.Equal(0, G("ActiveEvent"))
         End Using
     End Sub
@@ -33,7 +25,7 @@ Public Class EventTests
                 G.StartPlaying()
                 G("Progress") = 1
                 CType(G("Figh"), Fighter())(3) = CType(G("Friends"), ArrayList)(3)
-                Arrive(G, 83, 1, 21, Keys.Left)
+                G.Arrive(83, 1, 21, Keys.Left)
                 Assert.Equal(8, G("ActiveEvent"))
                 G.RunEvent(Answer)
                 Assert.Equal(Answer = Keys.Y, G("PromptOK"))
@@ -109,7 +101,7 @@ Public Class EventTests
             Assert.True(G.Hero.At(3, 5))
 
             G("Progress") = 3
-            Arrive(G, 97, 14, 2, Keys.Right)
+            G.Arrive(97, 14, 2, Keys.Right)
             Assert.Equal(98, G("MapID"))
             Assert.Equal(0, G("ActiveEvent"))
         End Using
@@ -123,7 +115,7 @@ Public Class EventTests
             Dim Figh As Fighter() = G("Figh")
             Figh(1) = CType(G("Friends"), ArrayList)(1)
             CType(G("Mystuff"), Inventory).Add(New InvItemSlot(InvItemTypes.Metal_Box, 1))
-            Arrive(G, 97, 14, 2, Keys.Right)
+            G.Arrive(97, 14, 2, Keys.Right)
             Assert.Equal(12, G("ActiveEvent"))
             G.RunEvent()
             G.Tick(30)

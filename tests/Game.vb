@@ -88,6 +88,14 @@ Public Class Game
         Map.DrawMap16(Value("MapGFX"), Value("Tileset"))
     End Sub
 
+    ' From (X, Y) of map MapID one step D onto an exit, then the fade to the linked map.
+    Public Sub Arrive(ByVal MapID As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal D As Keys)
+        Place(MapID, X, Y)
+        StepHero(D)
+        Assert.Equal(Dispmode.FadeToNextMap, Mode)
+        Tick(29)
+    End Sub
+
     ' One step: the arrow pressed, then the clock until the step is done.
     Public Sub StepHero(ByVal D As Keys, Optional ByVal Shift As Boolean = False)
         Invoke("Isla_KeyDown", Form, New KeyEventArgs(If(Shift, D Or Keys.Shift, D)))

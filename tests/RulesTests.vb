@@ -158,7 +158,7 @@ Public Class CriticalTests
     Public Sub AboutOneHitInEightIsCriticalAndHitsHarder()
         Dim R As New Random(3)
         Dim A As Fighter = FighterTests.NewFighter(100, 5)
-        Dim Crits, Hits As Integer
+        Dim Crits As Integer
         For I As Integer = 1 To 800
             Dim T As Fighter = FighterTests.NewFighter(1000, 1)
             Dim WasCritical As Boolean = False
