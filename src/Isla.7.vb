@@ -200,7 +200,7 @@ Partial Public Class Isla
                 ReturnFramesPassed = 0
                 'Next line is patch for not clearing skilllists back with advantage...
                 MnSelIndex = 0 'Stuck here until I get adv picture boxes no stuff.
-                AttackSelMenu = 0 'Setting back danger of crash with highlighting (integer 7)
+                AttackSelMenu = -1 'Setting back danger of crash with highlighting (integer 7)
                 Boombox.PlayMusic(Mapmusic, Musicpos)
         End Select
         ' The counter advances on every call, including calls that match no case.

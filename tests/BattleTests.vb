@@ -50,6 +50,23 @@ Public Class BattleTests
     End Sub
 
     <Fact>
+    Public Sub ALaterBattleOpensOnTheCommandMenu()
+        Using G As New Game
+            EnterBattle(G)
+            Fight(G, Dispmode.WinBattle, Keys.Enter)
+            Fight(G, Dispmode.MapScreen)
+            G.Place(4, 2, 1)
+            G.StepHero(Keys.Left)
+            G.Tick(20)
+            Assert.Equal(Dispmode.BattleScreen, G.Mode)
+            Assert.Equal(-1, G("AttackSelMenu"))
+            G.Press(Keys.Down) : G.Press(Keys.Down) : G.Press(Keys.Down)
+            G.Press(Keys.Enter, 0)
+            Assert.NotEqual(0, G("RunningState"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ADefeatShowsGameOverThenClosesTheGame()
         Using G As New Game
             EnterBattle(G)
