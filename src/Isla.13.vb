@@ -267,7 +267,7 @@ xyz:
         Select Case Ec
             Case 0
                 If Evynts.Get(3) Then
-                    Ec = 5
+                    EventCounter = 5
                     GoTo luma
                 End If
 
@@ -629,7 +629,9 @@ xyy:
 
                     Skypic = New Bitmap("sky4.bmp") : Landpic = New Bitmap("grd8.bmp")
                     ' The opponent is whatever sits at index 0, so it has to be read before
-                    ' RemoveAt drops it.
+                    ' RemoveAt drops it. After a saved game is loaded EventBin is empty, so the
+                    ' guard that Event 13 placed is made again.
+                    If EventBin.Count = 0 Then AddOccToBoth(New TileBasisFormat.MapCursor(19, 3, 256, Self.Boundary, 21, 56))
                     FightingWith = EventBin(0, False)
                     EventBin.RemoveAt(0)
                     Evynts.Set(6, True)

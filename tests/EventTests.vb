@@ -108,6 +108,22 @@ Public Class EventTests
     End Sub
 
     <Fact>
+    Public Sub TheJunctionBriefingIsGivenOnce()
+        Using G As New Game
+            G.StartPlaying()
+            G("Progress") = 1
+            G.Arrive(60, 30, 10, Keys.Right)
+            Assert.Equal(10, G("ActiveEvent"))
+            G.RunEvent()
+            G.Arrive(60, 30, 10, Keys.Right)
+            Assert.Equal(10, G("ActiveEvent"))
+            G.Tick(10)
+            Assert.Equal(0, G("ActiveEvent"))
+            Assert.Null(G("Caption"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheBriefingWithTheMetalBoxSendsThePartyOn()
         Using G As New Game
             G.StartPlaying()

@@ -52,6 +52,31 @@ Public Class SaveLoadTests
     End Sub
 
     <Fact>
+    Public Sub TheSecondGuardStillFightsInAGameLoadedAfterTheFirst()
+        IO.File.Delete("guard.pii")
+        Using G As New Game
+            G.StartPlaying()
+            G.Place(0, 6, 6)
+            CType(G("Evynts"), BitArray)(5) = True
+            SaveAs(G, "guard")
+        End Using
+        Using G As New Game
+            G.StartPlaying()
+            G.Press(Keys.O)
+            Type(G, "guard")
+            G.Press(Keys.Enter, 97)
+            G.Place(144, 5, 2)
+            G.StepHero(Keys.Right)
+            Assert.Equal(14, G("ActiveEvent"))
+            G.RunEvent()
+            Assert.Equal(Dispmode.SegToBattle, G.Mode)
+            Assert.True(CType(G("Evynts"), BitArray)(6))
+            Assert.Equal(CType(G("Enemies"), ArrayList)(21).IDNumber, BattleTests.Battlers(G).PickFighter(5).IDNumber)
+        End Using
+        IO.File.Delete("guard.pii")
+    End Sub
+
+    <Fact>
     Public Sub SavingNeedsASavePointAndAskBeforeOverwriting()
         IO.File.Delete("round2.pii")
         Using G As New Game
