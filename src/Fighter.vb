@@ -213,6 +213,7 @@ Namespace Island
         IDNumber = IDNum : Me.OnGoodTeam = OnGoodTeam : ExperienceStatus = ExpState : NextLevel = ExpState.X : Auxiliary = Aux : mSpeed = Speed
         SkillList = CType(Skillz, Skills()) : Me.Status = Status
         ElemDef = ElemDefs : StatDef = StatDefs : CounteringTarget = -1
+        ResetStrap()
     End Sub
 
     Public Event HPLow As HPLowEventHandler
@@ -352,8 +353,8 @@ Namespace Island
         Dim MyRes As Boolean
         If (Status And StatusEffects.Dizziness) = StatusEffects.Dizziness Then
             ' Addition binds before the shift here, so this is a shift by 17, which halves the
-            ' threshold.
-            MyRes = Ri.Next(65535) <= (Me.Accuracy * CLng(65536 - Target.MyEvade)) >> 16 + 1
+            ' threshold. A roll above it misses, as in the branch below.
+            MyRes = Ri.Next(65535) > (Me.Accuracy * CLng(65536 - Target.MyEvade)) >> 16 + 1
         Else
             ' The threshold is Accuracy * (65536 - evade) >> 16. With Accuracy 40000 and evade
             ' 16384 it is 30000, so a roll from 0 to 30000 gives CBool(0) = False, a hit. HitRatio
@@ -663,28 +664,30 @@ Namespace Island
         Dim Temp As Byte = CByte(255 * (S + 4) / 10.0F)
         Return Temp
     End Function
+    ' One generator for every status roll, so rolls made in the same clock tick still differ.
+    Private Shared StatusRoll As New Random
     Public Sub PutToSleep(ByVal CheckStatusDefense As Boolean)
         ' The effect lands when StatDef is below a roll of 0 to 255. StatDef 64 lands 191 times in
         ' 256, and 255 never lands.
-        If Not CheckStatusDefense OrElse StatDef(1) < New Random().Next(256) Then
+        If Not CheckStatusDefense OrElse StatDef(1) < StatusRoll.Next(256) Then
             Status = Status Or StatusEffects.Asleep
             Sleepiness = 0
         End If
     End Sub
     Public Sub StopMe(ByVal CheckStatusDefense As Boolean)
-        If Not CheckStatusDefense OrElse StatDef(3) < New Random().Next(256) Then
+        If Not CheckStatusDefense OrElse StatDef(3) < StatusRoll.Next(256) Then
             Status = Status Or StatusEffects.Stopped
             Stoptime = 0
         End If
     End Sub
     Public Sub Freeze(ByVal CheckStatusDefense As Boolean)
-        If Not CheckStatusDefense OrElse StatDef(4) < New Random().Next(256) Then
+        If Not CheckStatusDefense OrElse StatDef(4) < StatusRoll.Next(256) Then
             Status = Status Or StatusEffects.Frozen
             Thawtime = 0
         End If
     End Sub
     Public Sub PoisonMe(ByVal CheckStatusDefense As Boolean)
-        If Not CheckStatusDefense OrElse StatDef(0) < New Random().Next(256) Then Status = Status Or StatusEffects.Poisoned
+        If Not CheckStatusDefense OrElse StatDef(0) < StatusRoll.Next(256) Then Status = Status Or StatusEffects.Poisoned
     End Sub
     Public Sub SetAntidote()
         Antidotetime = 1

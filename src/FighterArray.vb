@@ -165,18 +165,17 @@ Public Class FighterArray
                 AddHandler Value.CriticalHit, AddressOf At_Critical
                 AddHandler Value.DodgedAttack, AddressOf At_Dodge
                 AddHandler Value.LevelUp, AddressOf At_Level
-            Else
-                ' Assigning Nothing detaches the current occupant, so it no longer reports through
-                ' this array.
-                If Fighters(Index - 1) IsNot Nothing Then
-                    RemoveHandler Fighters(Index - 1).HPChanged, AddressOf At_HPChange
-                    RemoveHandler Fighters(Index - 1).HPHigh, AddressOf At_HPHigh
-                    RemoveHandler Fighters(Index - 1).HPLow, AddressOf At_HPLow
-                    RemoveHandler Fighters(Index - 1).KOd, AddressOf At_KO
-                    RemoveHandler Fighters(Index - 1).CriticalHit, AddressOf At_Critical
-                    RemoveHandler Fighters(Index - 1).DodgedAttack, AddressOf At_Dodge
-                    RemoveHandler Fighters(Index - 1).LevelUp, AddressOf At_Level
-                End If
+            End If
+            ' Assigning Nothing or another fighter detaches the current occupant, so it no longer
+            ' reports through this array.
+            If Fighters(Index - 1) IsNot Nothing AndAlso Fighters(Index - 1) IsNot Value Then
+                RemoveHandler Fighters(Index - 1).HPChanged, AddressOf At_HPChange
+                RemoveHandler Fighters(Index - 1).HPHigh, AddressOf At_HPHigh
+                RemoveHandler Fighters(Index - 1).HPLow, AddressOf At_HPLow
+                RemoveHandler Fighters(Index - 1).KOd, AddressOf At_KO
+                RemoveHandler Fighters(Index - 1).CriticalHit, AddressOf At_Critical
+                RemoveHandler Fighters(Index - 1).DodgedAttack, AddressOf At_Dodge
+                RemoveHandler Fighters(Index - 1).LevelUp, AddressOf At_Level
             End If
             Fighters(Index - 1) = Value
         End Set

@@ -148,7 +148,7 @@ Partial Public Class Isla
     End Sub
     Public Sub EquipWeapon(ByVal Ite As InvItemTypes, ByVal F As Fighter)
         ' The current weapon goes back into the inventory before the fighter's ID is checked. The
-        ' new item is removed only when that ID matches.
+        ' new item is removed only when that ID matches; otherwise the old weapon is taken back.
         Mystuff.Add(New InvItemSlot(F.Weapon, 1))
         Select Case Ite
             Case InvItemTypes.Iron_Salgador
@@ -186,11 +186,12 @@ Partial Public Class Isla
                     Mystuff.Remove(New InvItemSlot(Ite, 1))
                 End If
         End Select
+        If F.Weapon <> Ite Then Mystuff.Remove(New InvItemSlot(F.Weapon, 1))
     End Sub
 
     Public Sub EquipArmor(ByVal Ite As InvItemTypes, ByVal F As Fighter)
-        ' The current armour returns to the inventory before the new suit is put on. An item other
-        ' than the two suits below still puts the old armour back in the inventory.
+        ' The current armour returns to the inventory before the new suit is put on. After an item
+        ' other than the two suits below the old armour, still worn, is taken back.
         Mystuff.Add(New InvItemSlot(F.Armor, 1))
         Select Case Ite
             Case InvItemTypes.IPR_Suit
@@ -203,10 +204,11 @@ Partial Public Class Isla
                 F.ArmorDef = New Derivector(5000, 8, 1)
                 Mystuff.Remove(New InvItemSlot(Ite, 1))
         End Select
+        If F.Armor <> Ite Then Mystuff.Remove(New InvItemSlot(F.Armor, 1))
     End Sub
     Public Sub EquipStrap(ByVal Ite As InvItemTypes, ByVal F As Fighter)
-        ' An item other than the three straps below still returns the old strap to the inventory
-        ' and clears its bonuses.
+        ' An item other than the three straps below still clears the old strap's bonuses, but the
+        ' old strap stays on and is taken back from the inventory.
         Mystuff.Add(New InvItemSlot(F.Strap, 1))
         ' The old strap's bonuses are cleared first, so that only the new strap's values apply.
         ' Each case below sets just the one field its strap changes.
@@ -228,6 +230,7 @@ Partial Public Class Isla
                 Mystuff.Remove(New InvItemSlot(Ite, 1))
                 F.Strap = Ite
         End Select
+        If F.Strap <> Ite Then Mystuff.Remove(New InvItemSlot(F.Strap, 1))
     End Sub
     Function GetItemDescription(ByVal I As InvItemTypes) As String
         Select Case I

@@ -690,8 +690,8 @@ Partial Public Class Isla
             Case 7
                 MapScreen(False)
             Case 8
-                ' These bitmaps load from paths relative to the current directory, while the wave
-                ' files above are built from Application.StartupPath.
+                ' These bitmaps load from paths relative to the current directory, which Load set
+                ' to Application.StartupPath, where the wave files above are read too.
                 Skypic = New Bitmap("sky2.bmp")
                 Landpic = New Bitmap("grd4.bmp")
                 Boombox.PlayMusic(MusicPath & "\Aerodefense2.mid")

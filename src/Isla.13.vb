@@ -115,7 +115,7 @@ Partial Public Class Isla
                     Walk = 0
                     Run = 0
                 Else
-                    Ec = 16
+                    EventCounter = 16
                     GoTo zzz
                 End If
 
@@ -326,9 +326,9 @@ asdf:
         Select Case Ec
             Case 0
                 ' Both progress 3 and one metal box are required. The jump skips adding the four
-                ' occupants but still draws the map at BL.
+                ' occupants but still draws the map at BL, and step 300 then ends the event.
                 If Progress <> 3 OrElse Not Mystuff.Has(New InvItemSlot(InvItemTypes.Metal_Box, 1), False) Then
-                    Ec = 300
+                    EventCounter = 300
                     GoTo BL
                 End If
 

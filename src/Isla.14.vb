@@ -18,7 +18,7 @@ Partial Public Class Isla
                 Walk = 0
                 Run = 0
                 If Evynts.Get(7) Then
-                    Ec = TILESY
+                    EventCounter = TILESY
                 End If
             Case Is = 2
                 Guard = New TileBasisFormat.MapCursor(11, 10, NUMEVENTS, Self.Boundary, 22, 57)

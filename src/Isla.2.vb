@@ -331,7 +331,7 @@ Partial Public Class Isla
             Else
                 MyMode = Dispmode.MapScreen : GFX.FillRectangle(Darkener, ClientRectangle) : PresentMap()
             End If
-        ElseIf ItemWindowRightPanel = 3 Then
+        ElseIf ItemWindowRightPanel = 3 AndAlso RightPanelActive Then
             ' R/T raise or lower red, G/H raise or lower green, and B/N raise or lower blue, for
             ' the row picked by MnSelIndex (0 to 7). Reaching a limit plays walk.wav.
             Dim HeromForm As Color, HooSet As Boolean
@@ -346,41 +346,40 @@ Partial Public Class Isla
                 Case 7 : HeromForm = ImptBrsh.Color
             End Select
             If ek = Keys.R Then
-                ' Steps of 5 land exactly on 255 and 0 only when the component is a multiple of 5.
-                ' Color.FromArgb throws for any value outside 0 to 255. The three-argument form
-                ' also resets alpha to 255.
+                ' Steps of 5 stop at 255 and 0, since Color.FromArgb throws for any value outside
+                ' 0 to 255. Alpha is kept.
                 If HeromForm.R < 255 Then
-                    HeromForm = Color.FromArgb(HeromForm.R + 5, HeromForm.G, HeromForm.B)
+                    HeromForm = Color.FromArgb(HeromForm.A, Math.Min(HeromForm.R + 5, 255), HeromForm.G, HeromForm.B)
                     If HeromForm.R = 255 Then Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
                 End If
 
             ElseIf ek = Keys.T Then
                 If HeromForm.R > 0 Then
-                    HeromForm = Color.FromArgb(HeromForm.R - 5, HeromForm.G, HeromForm.B)
+                    HeromForm = Color.FromArgb(HeromForm.A, Math.Max(HeromForm.R - 5, 0), HeromForm.G, HeromForm.B)
                     If HeromForm.R = 0 Then Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
 
                 End If
             ElseIf ek = Keys.G Then
                 If HeromForm.G < 255 Then
-                    HeromForm = Color.FromArgb(HeromForm.R, HeromForm.G + 5, HeromForm.B)
+                    HeromForm = Color.FromArgb(HeromForm.A, HeromForm.R, Math.Min(HeromForm.G + 5, 255), HeromForm.B)
                     If HeromForm.G = 255 Then Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
 
                 End If
             ElseIf ek = Keys.H Then
                 If HeromForm.G > 0 Then
-                    HeromForm = Color.FromArgb(HeromForm.R, HeromForm.G - 5, HeromForm.B)
+                    HeromForm = Color.FromArgb(HeromForm.A, HeromForm.R, Math.Max(HeromForm.G - 5, 0), HeromForm.B)
                     If HeromForm.G = 0 Then Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
 
                 End If
             ElseIf ek = Keys.B Then
                 If HeromForm.B < 255 Then
-                    HeromForm = Color.FromArgb(HeromForm.R, HeromForm.G, HeromForm.B + 5)
+                    HeromForm = Color.FromArgb(HeromForm.A, HeromForm.R, HeromForm.G, Math.Min(HeromForm.B + 5, 255))
                     If HeromForm.B = 255 Then Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
 
                 End If
             ElseIf ek = Keys.N Then
                 If HeromForm.B > 0 Then
-                    HeromForm = Color.FromArgb(HeromForm.R, HeromForm.G, HeromForm.B - 5)
+                    HeromForm = Color.FromArgb(HeromForm.A, HeromForm.R, HeromForm.G, Math.Max(HeromForm.B - 5, 0))
                     If HeromForm.B = 0 Then Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
 
                 End If

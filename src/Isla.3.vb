@@ -435,7 +435,7 @@ Partial Public Class Isla
                     FadeMap(True)
                 Else
                     If Occupants.Count > 1 Then Occupants.Sort()
-                    If Me(Self.Heading) AndAlso Self.Move(Self.Heading, Map, Blocked) = 1 AndAlso ActiveEvent = 0 Then
+                    If Me(Self.Heading) AndAlso ActiveEvent = 0 AndAlso Self.Move(Self.Heading, Map, Blocked) = 1 Then
                         Run = 2
                         Occupants.UpdateByIndexReassign(Self)
                     Else

@@ -57,7 +57,7 @@ Partial Public Class Isla
                 Times = -1
                 ' Frame 0 creates a new ImageAttributes on the next transition, so it is not
                 ' needed between fades.
-                ARS = Nothing
+                ARS.Dispose() : ARS = Nothing
                 MyMode = Dispmode.ItemDisplay
         End Select
         Times += 1
@@ -186,7 +186,7 @@ Partial Public Class Isla
                                 If .SkillList(5) > 0 Then GFX.DrawString(.SkillList(5).ToString, Me.Font, DfltBrsh, 445, 40 + 60 * Z) Else GFX.DrawString("---", Me.Font, DfltBrsh, 445, 40 + 60 * Z)
                             End With
                         Else
-                            GFX.DrawString("o", Me.Font, DfltBrsh, 295, 10 + 80 * Z)
+                            GFX.DrawString("o", Me.Font, DfltBrsh, 295, 10 + 60 * Z)
                         End If
                     Next
                 Case MnSelStates.Status

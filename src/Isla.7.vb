@@ -271,7 +271,8 @@ Partial Public Class Isla
             ' passes it back when the map music resumes.
             Musicpos = Boombox.PlayMusic(MusicPath & "\Aerodynamic.mid")
             ' The backdrop depends on the tile value under the enemy cursor. Tiles not listed use
-            ' a night or a day pair.
+            ' a night or a day pair. The last battle's pair is released first.
+            If Skypic IsNot Nothing Then Skypic.Dispose() : Landpic.Dispose()
             Select Case Map(Collidee)
                 Case 29, 71, 73
                     Skypic = New Bitmap("sky0.bmp")
@@ -320,7 +321,7 @@ Partial Public Class Isla
             ' enemy slots 5 to 10 first.
             Number = (Number Mod 10) + 1
             Retries += 1
-        Loop While Battlers.PickFighter(Number) Is Nothing OrElse Battlers.PickFighter(Number).KnockedOut OrElse Retries >= 11
+        Loop While Retries < 11 AndAlso (Battlers.PickFighter(Number) Is Nothing OrElse Battlers.PickFighter(Number).KnockedOut)
         If Retries = 11 Then
             Return -1
         Else
@@ -335,7 +336,7 @@ Partial Public Class Isla
             ' Counts down and wraps 0 to 10.
             If Number <= 0 Then Number = 10
             Retries += 1
-        Loop While Battlers.PickFighter(Number) Is Nothing OrElse Battlers.PickFighter(Number).KnockedOut OrElse Retries >= 11
+        Loop While Retries < 11 AndAlso (Battlers.PickFighter(Number) Is Nothing OrElse Battlers.PickFighter(Number).KnockedOut)
         If Retries = 11 Then
             Return -1
         Else
@@ -356,13 +357,15 @@ Partial Public Class Isla
                 BattlersHaveLoopd = True
                 ResetSpeedList()
             End If
-        Loop While Battlers.PickFighter(Speedlist(Number)) Is Nothing OrElse _
+        Loop While Retries < 11 AndAlso (Battlers.PickFighter(Speedlist(Number)) Is Nothing OrElse _
          Battlers.PickFighter(Speedlist(Number)).CantMove OrElse _
-         Retries >= 11 OrElse (Battlers.PickFighter(Speedlist(Number)).Status And _
-                       StatusEffects.Slowed) = StatusEffects.Slowed AndAlso Ri.Next(2) = 0
+         (Battlers.PickFighter(Speedlist(Number)).Status And _
+                       StatusEffects.Slowed) = StatusEffects.Slowed AndAlso Ri.Next(2) = 0)
 
+        ' After 11 tries nobody can move. The turn goes to the head of the list, rebuilt at the
+        ' wrap, once the round's pause has let NewTurnAll wear the statuses down.
         If Retries = 11 Then
-            Return -1
+            Return 0
         Else
             Return Number
         End If
@@ -499,8 +502,9 @@ Partial Public Class Isla
             If CounterStatus Then
                 CounterStatus = False
                 Battlers.PickFighter(CurSource).CounteringTarget = -1
-                ' The fighter whose turn it was becomes the source again before the turn index
-                ' advances.
+                ' The fighter whose turn it was becomes the source again, and the counterer its
+                ' target, before the turn index advances.
+                CurTarget = CurSource
                 CurSource = TempSource
             End If
             If CurSource <= 4 Then

@@ -373,7 +373,7 @@ Partial Public Class Isla
                 End If
             Case 81
                 If Loc.At(3, 0) Then
-                    NextLoc = SetLoc(3, 6, 79)
+                    NextLoc = SetLoc(11, 6, 79)
                 End If
             Case 80
                 If Loc.At(3, 0) Then

@@ -356,6 +356,9 @@ Partial Public Class Isla
         ' runs before Load returns.
         Clock.Enabled = True
         Ri = New System.Random
+        ' Pictures and saves are named relative to the current directory, so it is set to the
+        ' program's folder, whatever folder the game was started from.
+        Environment.CurrentDirectory = Application.StartupPath
         ' Must run before Map.DrawMap, which draws from Tileset.
         Loadpictures()
         Me.Self = New Island.TileBasisFormat.MapCursor(2, 1, 0, New Rectangle(0, 0, TILESX, TILESY))
@@ -435,8 +438,9 @@ Partial Public Class Isla
     End Sub
 
     ''' <summary>
-    ''' The file names are relative to the current working directory. A missing or unreadable file
-    ''' throws and stops the rest of Load. GDI+ keeps each file locked while its Bitmap lives.
+    ''' The file names are relative to the current working directory, which Load sets to
+    ''' Application.StartupPath. A missing or unreadable file throws and stops the rest of Load.
+    ''' GDI+ keeps each file locked while its Bitmap lives.
     ''' </summary>
     Private Sub Loadpictures()
         Guardian = New Bitmap("Guardian4.gif")

@@ -30,8 +30,8 @@ Partial Public Class Isla
                 Case 99 'Initiation
                     AnimCycle = 19
                 Case 18
-                    ' Relative bitmap names resolve against the process's current directory. The
-                    ' sound files are built from Application.StartupPath instead.
+                    ' Relative bitmap names resolve against the current directory, which Load set
+                    ' to Application.StartupPath, where the sound files are read too.
                     AttackPicture = New Bitmap("rotatingblocks.bmp")
                 Case 17
                     SlopeIntercept = New Double(1) {}
@@ -40,7 +40,6 @@ Partial Public Class Isla
                     Else
                         SlopeIntercept(0) = (Battlers.Yof(CurSource) - Battlers.Yof(CurTarget)) / (Battlers(CurSource) - Battlers(CurTarget))
                     End If
-                    SlopeIntercept(0) = (Battlers.Yof(CurSource) - Battlers.Yof(CurTarget)) / (Battlers(CurSource) - Battlers(CurTarget))
                     ' The intercept is b = y - m*x. For example, a target at (100, 50) and a
                     ' source at (300, 150) give m = 0.5 and b = 0. Each frame then finds its y
                     ' from its x on that line.
@@ -391,7 +390,7 @@ Partial Public Class Isla
                         GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
                     End If
 
-                    If CurSource > 4 Then
+                    If CurSource <= 4 Then
                         CenterX = Battlers(CurSource) - 9
                         CenterY = Battlers.Yof(CurSource) - 6
                     Else

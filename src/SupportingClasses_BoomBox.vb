@@ -80,7 +80,7 @@ Public Class Sonic
                 S = "STOP " & IO.Path.GetFileNameWithoutExtension(Me.Mfn)
                 Temp = String.Empty
                 mciSendString(S, Temp, 0, 0)
-                Temp = "CLOSE ANIMATION"
+                Temp = "CLOSE " & IO.Path.GetFileNameWithoutExtension(Me.Mfn)
                 S = String.Empty
                 mciSendString(Temp, S, 0, 0)
                 Me.Mfn = ""
@@ -88,7 +88,7 @@ Public Class Sonic
                 Temp = "STOP " & IO.Path.GetFileNameWithoutExtension(Me.Mfn)
                 S = String.Empty
                 mciSendString(Temp, S, 0, 0)
-                Temp = "CLOSE ANIMATION"
+                Temp = "CLOSE " & IO.Path.GetFileNameWithoutExtension(Me.Mfn)
                 S = String.Empty
                 mciSendString(Temp, S, 0, 0)
                 Me.Mfn = ""

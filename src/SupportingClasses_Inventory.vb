@@ -136,6 +136,7 @@ Public Class Inventory
                 If items(index).Item = I.Item AndAlso items(index).Quantity >= I.Quantity Then
                     Has = True
                     If Remove Then Me.Remove(I)
+                    Exit For
                 End If
             Next
             Me.Arrange()
@@ -168,7 +169,7 @@ Public Class Inventory
 
     ''' <summary>
     ''' Moves each slot left by the number of empty slots before it, keeping filled slots in order
-    ''' at the front.
+    ''' at the front and empty ones after them.
     ''' </summary>
     Public Sub Arrange()
         Dim index As Integer
@@ -181,6 +182,10 @@ Public Class Inventory
             If items(index).Quantity = 0 Then
                 skip += 1
             End If
+        Next
+        ' The last skip slots were moved forward, so they are emptied.
+        For index = Inventory.SLOTCOUNT - skip To Inventory.SLOTCOUNTEX
+            items(index) = Nothing
         Next
     End Sub
 

@@ -127,6 +127,58 @@ Public Class BattleTests
     End Sub
 
     <Fact>
+    Public Sub SkillsPlayOnTheirOwnSideAndFromIt()
+        Using G As New Game
+            EnterBattle(G)
+            CType(G("Mystuff"), Inventory).Add(New InvItemSlot(InvItemTypes.Bazooka_Shell, 1))
+            G.Press(Keys.Down) : G.Press(Keys.Enter) : G.Press(Keys.Down) : G.Press(Keys.Enter)
+            G.Press(Keys.Up)
+            Assert.Equal(1, G("CurTarget"))
+            G.Press(Keys.Enter, 5)
+            Assert.False(Double.IsNaN(CType(G("SlopeIntercept"), Double())(0)))
+        End Using
+        Using G As New Game
+            EnterBattle(G)
+            Dim Hero As Fighter = Battlers(G).PickFighter(1), Target As Fighter = Battlers(G).PickFighter(5)
+            For I As Integer = 0 To 7
+                Hero.SkillList(I) = Skills.Drain
+            Next
+            G.Press(Keys.Down) : G.Press(Keys.Enter) : G.Press(Keys.Enter)
+            G.Press(Keys.Enter, 110)
+            Assert.True(Target.HP < Target.MaxHP)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AfterACounterTheHeroKeepsHisTarget()
+        Using G As New Game
+            EnterBattle(G)
+            Dim Hero As Fighter = Battlers(G).PickFighter(1), Monster As Fighter = Battlers(G).PickFighter(5)
+            Monster.Status = StatusEffects.Counterattack
+            Monster.MaxHP = 5000 : Monster.HP = 5000
+            Hero.HitRatio = 65535
+            G.Press(Keys.Enter) : G.Press(Keys.Enter, 2)
+            For I As Integer = 1 To 500
+                If G("CurSource") = 1 AndAlso G("AnimCycle") = 0 AndAlso Not G("BattlersHaveLoopd") Then Exit For
+                G.Tick()
+            Next
+            Assert.True(Hero.HP < Hero.MaxHP)
+            Assert.Equal(5, G("CurTarget"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABattleGoesOnWhenNobodyCanMove()
+        Using G As New Game
+            EnterBattle(G)
+            For Each Slot As Integer In {1, 5, 6}
+                Battlers(G).PickFighter(Slot).Status = StatusEffects.Asleep
+            Next
+            Fight(G, Dispmode.WinBattle, Keys.Enter, Keys.Enter)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnItemIsUsedOnATargetInBattle()
         Using G As New Game
             EnterBattle(G)

@@ -10,7 +10,6 @@ Public Class Game
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
     Public Sub New()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         Form = New Isla
         Form.Show()
     End Sub

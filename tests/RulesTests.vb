@@ -26,6 +26,23 @@ Public Class MapRulesTests
         Assert.Equal(0, C.Move(Direction.Up_Direction, Grid, New Short() {2, 9}))
         Assert.True(C.At(1, 0))
         Assert.Equal(Direction.Up_Direction, C.Heading)
+        Dim Walker As New MapCursor(0, 1, New Rectangle(0, 0, 3, 3))
+        Assert.Equal(1, Walker.Move(Direction.Right_Direction, 2, Grid, New Short() {2, 9}, True))
+        Assert.True(Walker.At(1, 1))
+        Assert.Equal(1, Walker.Move(Direction.Down_Direction, 1, Grid, New Short() {2, 9}, True))
+        Dim Others As New MapCursorSet
+        Others.Add(C)
+        Assert.Equal(-1, Others.CursorAtLocation(New TileLocation(2, 2)))
+    End Sub
+
+    <Fact>
+    Public Sub RedrawRectanglesReachTheMapEdgeAndTheTileLeft()
+        Dim Grid As New MapGrid(3, 3, 16, 16)
+        Assert.Equal(Rectangle.FromLTRB(16, 0, 48, 48), Grid.GetCloseRectangle(New TileLocation(2, 2)))
+        Assert.Equal(Rectangle.FromLTRB(0, 0, 32, 32), Grid.GetCloseRectangle(New TileLocation(0, 1), Direction.Left_Direction))
+        Dim Row As New MapGrid(5, 1, 16, 16)
+        Dim Crossed As BackgroundTile() = Row.GetTilesOfLine(8, 8, 72, 8, True)
+        Assert.Equal(New Integer() {1, 2, 3}, Array.ConvertAll(Crossed, Function(T) T.XLocation))
     End Sub
 End Class
 
@@ -42,9 +59,14 @@ Public Class InventoryTests
         Stuff.Remove(New InvItemSlot(InvItemTypes.H_Ration, 9))
         Assert.Equal(0, Stuff.Count(InvItemTypes.H_Ration))
         Assert.Equal(InvItemTypes.Venom, Stuff(0).Item)
+        Assert.Equal(0, Stuff(1).Quantity)
         Assert.True(Stuff.Has(New InvItemSlot(InvItemTypes.Venom, 1), True))
         Assert.Equal(0, Stuff.Count(InvItemTypes.Venom))
         Assert.False(Stuff.Has(New InvItemSlot(InvItemTypes.NoItem, 0), False))
+        Stuff(0) = New InvItemSlot(InvItemTypes.Venom, 5)
+        Stuff(1) = New InvItemSlot(InvItemTypes.Venom, 5)
+        Assert.True(Stuff.Has(New InvItemSlot(InvItemTypes.Venom, 2), True))
+        Assert.Equal(3, Stuff(1).Quantity)
     End Sub
 
     <Fact>
@@ -89,6 +111,16 @@ Public Class FighterTests
         AddHandler T.DodgedAttack, Sub() Dodged += 1
         Assert.True(Blind.NextHitAttemptFails(T, R))
         Assert.Equal(1, Dodged)
+        Blind.Status = StatusEffects.Dizziness
+        Assert.True(Blind.NextHitAttemptFails(T, R))
+    End Sub
+
+    <Fact>
+    Public Sub AnElementHitsAtTheTargetsOwnDefence()
+        Dim T As Fighter = NewFighter(1000, 1)
+        T.ElemDef = New Byte() {128, 128, 128, 128, 128, 128}
+        NewFighter(100, 5).AtkNonPhysical(T, New Random(1), 1, 1, ElementAttack.Fire)
+        Assert.InRange(T.HP, 1, 999)
     End Sub
 
     <Fact>
@@ -137,6 +169,9 @@ Public Class FighterArrayTests
         F.MissMe()
         Assert.Equal(New Integer() {2, -2, 20}, Seen.ToArray)
         Arr.PickFighter(2) = Nothing
+        F.MissMe()
+        Arr.PickFighter(2) = F
+        Arr.PickFighter(2) = FighterTests.NewFighter(100, 5)
         F.MissMe()
         Assert.Equal(3, Seen.Count)
     End Sub

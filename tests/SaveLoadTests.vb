@@ -107,6 +107,31 @@ Public Class SaveLoadTests
     End Sub
 
     <Fact>
+    Public Sub TheGamePlaysSavesAndLoadsWhenStartedFromAnotherFolder()
+        Dim Home As String = AppDomain.CurrentDomain.BaseDirectory
+        IO.File.Delete(IO.Path.Combine(Home, "away.pii"))
+        Environment.CurrentDirectory = IO.Path.GetTempPath()
+        Using G As New Game
+            G.StartPlaying()
+            G.Place(0, 6, 5)
+            G.StepHero(Keys.Down)
+            SaveAs(G, "away")
+            Assert.True(IO.File.Exists(IO.Path.Combine(Home, "away.pii")))
+            G.Press(Keys.O)
+            Type(G, "away")
+            G.Press(Keys.Enter)
+            Assert.Equal(Dispmode.LoadingGame, G.Mode)
+            G.Tick(97)
+            G("Progress") = 1
+            G.Arrive(50, 4, 1, Keys.Up)
+            Assert.Equal(5, G("ActiveEvent"))
+            G.RunEvent()
+            Assert.Equal(Dispmode.SegToBattle, G.Mode)
+        End Using
+        IO.File.Delete(IO.Path.Combine(Home, "away.pii"))
+    End Sub
+
+    <Fact>
     Public Sub LoadingAMissingFileSaysSo()
         Using G As New Game
             G.StartPlaying()

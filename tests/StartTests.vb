@@ -61,6 +61,21 @@ Public Class WalkTests
     End Sub
 
     <Fact>
+    Public Sub AHeldRunStopsOnATileThatStartsAnEvent()
+        Using G As New Game
+            G.StartPlaying()
+            G.Place(48, 6, 5)
+            G.Invoke("Isla_KeyDown", G.Form, New KeyEventArgs(Keys.Left Or Keys.Shift))
+            For I As Integer = 1 To 20
+                If G("ActiveEvent") <> 0 Then Exit For
+                G.Tick()
+            Next
+            Assert.Equal(4, G("ActiveEvent"))
+            Assert.True(G.Hero.At(3, 5))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OtherKeysDoNotMoveTheHero()
         Using G As New Game
             G.StartPlaying()
@@ -105,6 +120,9 @@ Public Class MapChangeTests
             G.Tick(30)
             Assert.Equal(0, G("MapID"))
             Assert.True(G.Hero.At(7, 4))
+            G.Arrive(81, 3, 1, Keys.Up)
+            Assert.Equal(79, G("MapID"))
+            Assert.True(G.Hero.At(11, 6))
         End Using
     End Sub
 

@@ -67,11 +67,12 @@ Namespace Island.TileBasisFormat
         End Function
         Public Function Move(ByVal D As Direction, ByVal Distance As Integer, ByRef Map As MapGrid, ByVal BlockedData() As Short, ByVal FullPathCheck As Boolean) As Integer
             Dim Dest As TileLocation = Tilelocation
+            Move = Distance
             For i As Integer = 1 To Distance
                 Dest = Dest.MoveByDirection(D)
                 ' Stepping back undoes the failed step. Move = i - 1 counts the steps completed
                 ' before it.
-                If Not Dest.InBounds(MyBounds) OrElse Array.BinarySearch(BlockedData, Map.At(mTL.TX, mTL.TY)) >= 0 Then
+                If Not Dest.InBounds(MyBounds) OrElse Array.BinarySearch(BlockedData, Map.At(Dest.TX, Dest.TY)) >= 0 Then
                     Dest = Dest.MoveByDirection(TileLocation.AboutFace(D))
                     Move = i - 1
                     ' Setting i to Distance ends the loop after this pass.

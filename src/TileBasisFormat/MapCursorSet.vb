@@ -93,6 +93,8 @@ Namespace Island.TileBasisFormat
         End Function
 
         Function CursorAtLocation(ByVal TL As TileLocation) As Integer
+            ' -1 when no cursor stands there, as IndexOf gives.
+            CursorAtLocation = -1
             For n As Integer = 0 To Cursors.Count - 1
                 Dim y As MapCursor = CType(Cursors.Item(n), MapCursor)
                 Dim z As TileLocation = y.Tilelocation

@@ -132,16 +132,14 @@ Public Class MapGrid
     Public Sub FillMap(ByVal Filename As String)
         Dim x, y As Integer
         Dim Value As Short
-        Dim FILE As New FileStream(Filename, FileMode.Open)
-        Dim reader As New BinaryReader(FILE)
-        For y = 0 To HeightE
-            For x = 0 To WidthE
-                Value = reader.ReadInt16()
-                mTiles(x, y).Data = Value
-            Next x
-        Next y
-        reader.Close()
-        FILE.Close()
+        Using FILE As New FileStream(Filename, FileMode.Open), reader As New BinaryReader(FILE)
+            For y = 0 To HeightE
+                For x = 0 To WidthE
+                    Value = reader.ReadInt16()
+                    mTiles(x, y).Data = Value
+                Next x
+            Next y
+        End Using
     End Sub
     Public Sub FillMap(ByVal Shorts() As Short)
         Dim ShortsMarker As Integer = 0
@@ -335,7 +333,7 @@ Public Class MapGrid
         ' to 6 and rows 3 to 6.
         Return Rectangle.FromLTRB( _
         Math.Max((TL.TX - 1), 0) * FinalTileSize.Width, Math.Max((TL.TY - 2), 0) * FinalTileSize.Height, _
-        Math.Min((TL.TX + 2), Me.FinalColumn) * FinalTileSize.Width, Math.Min((TL.TY + 2), Me.FinalRow) * FinalTileSize.Height)
+        Math.Min((TL.TX + 2), Me.FinalColumn + 1) * FinalTileSize.Width, Math.Min((TL.TY + 2), Me.FinalRow + 1) * FinalTileSize.Height)
     End Function
     ''' <summary>
     ''' A direction outside the four handled leaves all edges at zero and returns an empty rectangle
@@ -346,23 +344,23 @@ Public Class MapGrid
         If Moved = Direction.Down_Direction Then
             p = Math.Max(TL.TX, 0) * FinalTileSize.Width
             y = Math.Max(TL.TY - 2, 0) * FinalTileSize.Height
-            x = Math.Min(TL.TX + 1, Me.FinalColumn) * FinalTileSize.Width
-            q = Math.Min(TL.TY + 1, Me.FinalRow) * FinalTileSize.Height
+            x = Math.Min(TL.TX + 1, Me.FinalColumn + 1) * FinalTileSize.Width
+            q = Math.Min(TL.TY + 1, Me.FinalRow + 1) * FinalTileSize.Height
         ElseIf Moved = Direction.Left_Direction Then
             p = Math.Max(TL.TX, 0) * FinalTileSize.Width
             y = Math.Max(TL.TY - 1, 0) * FinalTileSize.Height
-            x = Math.Min(TL.TX + 1, Me.FinalColumn) * FinalTileSize.Width
-            q = Math.Min(TL.TY + 1, Me.FinalRow) * FinalTileSize.Height
+            x = Math.Min(TL.TX + 2, Me.FinalColumn + 1) * FinalTileSize.Width
+            q = Math.Min(TL.TY + 1, Me.FinalRow + 1) * FinalTileSize.Height
         ElseIf Moved = Direction.Right_Direction Then
             p = Math.Max(TL.TX - 1, 0) * FinalTileSize.Width
             y = Math.Max(TL.TY - 1, 0) * FinalTileSize.Height
-            x = Math.Min(TL.TX + 1, Me.FinalColumn) * FinalTileSize.Width
-            q = Math.Min(TL.TY + 1, Me.FinalRow) * FinalTileSize.Height
+            x = Math.Min(TL.TX + 1, Me.FinalColumn + 1) * FinalTileSize.Width
+            q = Math.Min(TL.TY + 1, Me.FinalRow + 1) * FinalTileSize.Height
         ElseIf Moved = Direction.Up_Direction Then
             p = Math.Max(TL.TX, 0) * FinalTileSize.Width
             y = Math.Max(TL.TY - 1, 0) * FinalTileSize.Height
-            x = Math.Min(TL.TX + 1, Me.FinalColumn) * FinalTileSize.Width
-            q = Math.Min(TL.TY + 2, Me.FinalRow) * FinalTileSize.Height
+            x = Math.Min(TL.TX + 1, Me.FinalColumn + 1) * FinalTileSize.Width
+            q = Math.Min(TL.TY + 2, Me.FinalRow + 1) * FinalTileSize.Height
         End If
         Return Rectangle.FromLTRB(p, y, x, q)
     End Function
@@ -844,13 +842,12 @@ Public Class MapGrid
                 End If
             End While
         End If
-        ' Drops the first and last entries of the list. Because the destination is never added,
-        ' the last entry is the tile before it, and a single entry is simply removed.
+        ' The destination is never added, so only the start tile, the first entry, is left to drop.
         If RemoveEndPoints Then
             If L.Count = 1 Then
                 L.RemoveAt(0)
             ElseIf L.Count > 1 Then
-                L.RemoveAt(L.Count - 1) : L.RemoveAt(0)
+                L.RemoveAt(0)
             End If
         End If
         ' lineCurr is non-null here because the loop only exits on reaching the destination tile,

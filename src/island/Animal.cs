@@ -16,6 +16,7 @@ namespace island
             this.kBorn = kBorn;
             this.kEatMeal = kEatMeal;
         }
+        public Animal Copy() { return (Animal)MemberwiseClone(); }
         public void Born()
         {
             // Rounded growth: Count 10, kBorn 0.25 gives 12.5, rounded to even 12, so Count

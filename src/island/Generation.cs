@@ -24,11 +24,10 @@ namespace island
             Grass = new TGrass(rnd.Next(MaxGrass), rnd.NextDouble());
             Rabbit = new Animal(rnd.Next(MaxRabbit), rnd.NextDouble(), rnd.NextDouble(), rnd.NextDouble());
             Wolf = new Animal(rnd.Next(MaxWolf), rnd.NextDouble(), rnd.NextDouble(), rnd.NextDouble());
-            // These share the same objects as Grass, Rabbit and Wolf, so ToStringInit reports the
-            // current counts with the starting rates.
-            InitGrass = Grass;
-            InitRabbit = Rabbit;
-            InitWolf = Wolf;
+            // Copies, so ToStringInit still reports the starting counts after Life has run.
+            InitGrass = Grass.Copy();
+            InitRabbit = Rabbit.Copy();
+            InitWolf = Wolf.Copy();
         }
 
         public Int64 CheckGeneration()

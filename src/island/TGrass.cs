@@ -15,13 +15,13 @@ namespace island
             Count = c;
             this.kGrow = kGrow;
         }
+        public TGrass Copy() { return (TGrass)MemberwiseClone(); }
         public void Grow()
         {
             try
             {
-                // Growth is rounded to Int16, so once Count * kGrow passes 32767 the conversion
-                // throws and the catch caps Count at Int16.MaxValue.
-                Count=Count+Convert.ToInt16(Count * kGrow);
+                // Growth is rounded to Int64, as wide as Count.
+                Count=Count+Convert.ToInt64(Count * kGrow);
             }
             catch(Exception e)
             {
