@@ -156,7 +156,7 @@ Public Class BattleTests
             Dim Hero As Fighter = Battlers(G).PickFighter(1), Monster As Fighter = Battlers(G).PickFighter(5)
             Monster.Status = StatusEffects.Counterattack
             Monster.MaxHP = 5000 : Monster.HP = 5000
-            Hero.HitRatio = 65535
+            Hero.HitRatio = 65535 : Monster.HitRatio = 65535
             G.Press(Keys.Enter) : G.Press(Keys.Enter, 2)
             For I As Integer = 1 To 500
                 If G("CurSource") = 1 AndAlso G("AnimCycle") = 0 AndAlso Not G("BattlersHaveLoopd") Then Exit For
