@@ -190,8 +190,8 @@ Partial Public Class Isla
     End Sub
 
     Public Sub EquipArmor(ByVal Ite As InvItemTypes, ByVal F As Fighter)
-        ' The current armour returns to the inventory before the new suit is put on. After an item
-        ' other than the two suits below the old armour, still worn, is taken back.
+        ' The current armour returns to the inventory before the new suit is put on. For an item
+        ' other than the two suits below, the old armour stays on and is taken back out.
         Mystuff.Add(New InvItemSlot(F.Armor, 1))
         Select Case Ite
             Case InvItemTypes.IPR_Suit
