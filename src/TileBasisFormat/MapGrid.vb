@@ -843,13 +843,7 @@ Public Class MapGrid
             End While
         End If
         ' The destination is never added, so only the start tile, the first entry, is left to drop.
-        If RemoveEndPoints Then
-            If L.Count = 1 Then
-                L.RemoveAt(0)
-            ElseIf L.Count > 1 Then
-                L.RemoveAt(0)
-            End If
-        End If
+        If RemoveEndPoints AndAlso L.Count > 0 Then L.RemoveAt(0)
         ' lineCurr is non-null here because the loop only exits on reaching the destination tile,
         ' so its runtime type gives a typed array for the cast below.
         Dim arr As Array = L.ToArray(lineCurr.GetType)
