@@ -235,65 +235,65 @@ Partial Public Class Isla
     Function GetItemDescription(ByVal I As InvItemTypes) As String
         Select Case I
             Case InvItemTypes.Accuracy_Strap
-                Return ("Raises accuracy.")
+                Return "Raises accuracy."
             Case InvItemTypes.Anti_Poison
-                Return ("A strap that reduces the chance of being poisoned.")
+                Return "A strap that reduces the chance of being poisoned."
             Case InvItemTypes.B_Ration
                 ' Ration text is built from the recovery constants, so changing a constant also
                 ' updates what the player reads.
                 Return ("Restores " & BRATIONRECOVER.ToString & " HP.")
             Case InvItemTypes.Bazooka_Shell
-                Return ("A steel, cubical bazooka shell used for bazooka launching.")
+                Return "A steel, cubical bazooka shell used for bazooka launching."
             Case InvItemTypes.Earth_Stone
-                Return ("A rock that comes from the deep earth.")
+                Return "A rock that comes from the deep earth."
             Case InvItemTypes.Fire_Stone
-                Return ("A rock that emanates heat.")
+                Return "A rock that emanates heat."
             Case InvItemTypes.Gaselier_Dam_Key
-                Return ("The key to the Gaselier Dam entrance.")
+                Return "The key to the Gaselier Dam entrance."
             Case InvItemTypes.H_Ration
                 Return ("Restores " & HRATIONRECOVER.ToString & " HP.")
             Case InvItemTypes.Ice_Stone
-                Return ("A rock that holds its surroundings at a low temperature.")
+                Return "A rock that holds its surroundings at a low temperature."
             Case InvItemTypes.IPR_Suit
-                Return ("Impact and Pierce Resisting Suit raises physical defense. [4K,5,0]")
+                Return "Impact and Pierce Resisting Suit raises physical defense. [4K,5,0]"
             Case InvItemTypes.Iron_Salgador
-                Return ("Iron ball attached to the end of a stretchy spring. [6,4,1]")
+                Return "Iron ball attached to the end of a stretchy spring. [6,4,1]"
             Case InvItemTypes.Jinken_Suit
-                Return ("A leather Impact/Pierce resistance suit that raises physical defense. [5K,8,1]")
+                Return "A leather Impact/Pierce resistance suit that raises physical defense. [5K,8,1]"
             Case InvItemTypes.M_Ration
                 Return ("Restores " & MRATIONRECOVER.ToString & " HP.")
             Case InvItemTypes.Metal_Box
-                Return ("A metal box which may somehow raise stamina.")
+                Return "A metal box which may somehow raise stamina."
             Case InvItemTypes.P_Ration
                 Return ("Restores " & PRATIONRECOVER.ToString & " HP.")
             Case InvItemTypes.Poison_Antidote
-                Return ("Use to cure poison.  Takes four turns to fully recover.")
+                Return "Use to cure poison.  Takes four turns to fully recover."
             Case InvItemTypes.Quartz_Salgador
-                Return ("A chunk of quartz attached to the end of a stretchy spring. [11,3,1]")
+                Return "A chunk of quartz attached to the end of a stretchy spring. [11,3,1]"
             Case InvItemTypes.Silencer_15
-                Return ("A modified handgun that fires plastic bullets and suppresses noise. [10,4,0]")
+                Return "A modified handgun that fires plastic bullets and suppresses noise. [10,4,0]"
             Case InvItemTypes.Sledge_Hammer
-                Return ("A tall hammer with a pounding edge made from quartz.")
+                Return "A tall hammer with a pounding edge made from quartz."
             Case InvItemTypes.Steel_Salgador
-                Return ("A large steel ball attached to the end of a stretchy spring.")
+                Return "A large steel ball attached to the end of a stretchy spring."
             Case InvItemTypes.Tacet_15
-                Return ("A handgun that fires plastic bullets. [9,4,0]")
+                Return "A handgun that fires plastic bullets. [9,4,0]"
             Case InvItemTypes.Topaz_Salgador
-                Return ("A large chunk of topaz attached to the end of a stretchy spring.")
+                Return "A large chunk of topaz attached to the end of a stretchy spring."
             Case InvItemTypes.Utility_Hammer
-                Return ("A small hammer with a pounding edge made from polished wood. [4,8,3]")
+                Return "A small hammer with a pounding edge made from polished wood. [4,8,3]"
             Case InvItemTypes.Venom
-                Return ("A vial filled with a deadly poison.")
+                Return "A vial filled with a deadly poison."
             Case InvItemTypes.Volt_Stone
-                Return ("A rock that stores its own electrical energy.")
+                Return "A rock that stores its own electrical energy."
             Case InvItemTypes.Wake_Ball
-                Return ("A ball that you throw against someone and it wakes them up without damaging them.")
+                Return "A ball that you throw against someone and it wakes them up without damaging them."
             Case InvItemTypes.Water_Absorber
-                Return ("A strap that helps protect against a water attack.")
+                Return "A strap that helps protect against a water attack."
             Case InvItemTypes.Water_Stone
-                Return ("A rock that flows with moisture from the air.")
+                Return "A rock that flows with moisture from the air."
             Case InvItemTypes.Wind_Stone
-                Return ("A rock that courses with wind from the stratosphere.")
+                Return "A rock that courses with wind from the stratosphere."
             ' An item with no entry gets an empty description.
             Case Else
                 Return (String.Empty)
@@ -388,81 +388,81 @@ Partial Public Class Isla
     Public Function GetItemUnivCost(ByVal I As InvItemTypes) As Integer
         Select Case I
             Case InvItemTypes.Accuracy_Strap
-                Return (8000)
+                Return 8000
             Case InvItemTypes.Anti_Poison
-                Return (7500)
+                Return 7500
             Case InvItemTypes.B_Ration
-                Return (800)
+                Return 800
             Case InvItemTypes.Bazooka_Shell
-                Return (600)
+                Return 600
             Case InvItemTypes.Earth_Stone
-                Return (500)
+                Return 500
             Case InvItemTypes.Fire_Stone
-                Return (500)
+                Return 500
             Case InvItemTypes.Gaselier_Dam_Key
-                Return (0)
+                Return 0
             Case InvItemTypes.H_Ration
-                Return (250)
+                Return 250
             Case InvItemTypes.Ice_Stone
-                Return (500)
+                Return 500
             Case InvItemTypes.IPR_Suit
-                Return (2700)
+                Return 2700
             Case InvItemTypes.Iron_Salgador
-                Return (1800)
+                Return 1800
             Case InvItemTypes.Jinken_Suit
-                Return (5000)
+                Return 5000
             Case InvItemTypes.M_Ration
-                Return (1600)
+                Return 1600
             Case InvItemTypes.Metal_Box
-                Return (1000)
+                Return 1000
             Case InvItemTypes.P_Ration
-                Return (2400)
+                Return 2400
             Case InvItemTypes.Poison_Antidote
-                Return (250)
+                Return 250
             Case InvItemTypes.Quartz_Salgador
-                Return (3500)
+                Return 3500
             Case InvItemTypes.Silencer_15
-                Return (4000)
+                Return 4000
             Case InvItemTypes.Sledge_Hammer
-                Return (5000)
+                Return 5000
             Case InvItemTypes.Steel_Salgador
-                Return (5000)
+                Return 5000
             Case InvItemTypes.Tacet_15
-                Return (1500)
+                Return 1500
             Case InvItemTypes.Topaz_Salgador
-                Return (9000)
+                Return 9000
             Case InvItemTypes.Utility_Hammer
-                Return (2000)
+                Return 2000
             Case InvItemTypes.Venom
-                Return (500)
+                Return 500
             Case InvItemTypes.Volt_Stone
-                Return (500)
+                Return 500
             Case InvItemTypes.Wake_Ball
-                Return (100)
+                Return 100
             Case InvItemTypes.Water_Absorber
-                Return (10000)
+                Return 10000
             Case InvItemTypes.Water_Stone
-                Return (500)
+                Return 500
             Case InvItemTypes.Wind_Stone
-                Return (500)
+                Return 500
         End Select
         ' This is reached only when no case above returned.
-        Return (0)
+        Return 0
     End Function
 
     Public Function GetObjectiveDescription() As String
         ' For Progress outside 0-4 no case returns, so the function returns Nothing.
         Select Case Progress
             Case 0
-                Return ("Meet with sergeant in tradespot building of Antemano, Beregen.")
+                Return "Meet with sergeant in tradespot building of Antemano, Beregen."
             Case 1
-                Return ("Head east to Global Service League Headquarters.")
+                Return "Head east to Global Service League Headquarters."
             Case 2
-                Return ("Rest in the dormitories and await further instruction in the morning.")
+                Return "Rest in the dormitories and await further instruction in the morning."
             Case 3
-                Return ("Raid the ruins to the west and bring the ""hidden item"" back to the HQ Port.")
+                Return "Raid the ruins to the west and bring the ""hidden item"" back to the HQ Port."
             Case 4
-                Return ("Reactivate the turbines in the Gaselier Dam, located on the Alvar River, north of the city of Alvar.")
+                Return "Reactivate the turbines in the Gaselier Dam, located on the Alvar River, north of the city of Alvar."
         End Select
     End Function
 End Class
