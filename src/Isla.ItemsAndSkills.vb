@@ -241,7 +241,7 @@ Partial Public Class Isla
             Case InvItemTypes.B_Ration
                 ' Ration text is built from the recovery constants, so changing a constant also
                 ' updates what the player reads.
-                Return ("Restores " & BRATIONRECOVER.ToString & " HP.")
+                Return "Restores " & BRATIONRECOVER.ToString & " HP."
             Case InvItemTypes.Bazooka_Shell
                 Return "A steel, cubical bazooka shell used for bazooka launching."
             Case InvItemTypes.Earth_Stone
@@ -251,7 +251,7 @@ Partial Public Class Isla
             Case InvItemTypes.Gaselier_Dam_Key
                 Return "The key to the Gaselier Dam entrance."
             Case InvItemTypes.H_Ration
-                Return ("Restores " & HRATIONRECOVER.ToString & " HP.")
+                Return "Restores " & HRATIONRECOVER.ToString & " HP."
             Case InvItemTypes.Ice_Stone
                 Return "A rock that holds its surroundings at a low temperature."
             Case InvItemTypes.IPR_Suit
@@ -261,11 +261,11 @@ Partial Public Class Isla
             Case InvItemTypes.Jinken_Suit
                 Return "A leather Impact/Pierce resistance suit that raises physical defense. [5K,8,1]"
             Case InvItemTypes.M_Ration
-                Return ("Restores " & MRATIONRECOVER.ToString & " HP.")
+                Return "Restores " & MRATIONRECOVER.ToString & " HP."
             Case InvItemTypes.Metal_Box
                 Return "A metal box which may somehow raise stamina."
             Case InvItemTypes.P_Ration
-                Return ("Restores " & PRATIONRECOVER.ToString & " HP.")
+                Return "Restores " & PRATIONRECOVER.ToString & " HP."
             Case InvItemTypes.Poison_Antidote
                 Return "Use to cure poison.  Takes four turns to fully recover."
             Case InvItemTypes.Quartz_Salgador
@@ -296,7 +296,7 @@ Partial Public Class Isla
                 Return "A rock that courses with wind from the stratosphere."
             ' An item with no entry gets an empty description.
             Case Else
-                Return (String.Empty)
+                Return String.Empty
         End Select
     End Function
     ''' <summary>
@@ -334,24 +334,24 @@ Partial Public Class Isla
         CheckSkillRequirements = False
         Select Case S
             Case Skills.Bazooka
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Bazooka_Shell, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Bazooka_Shell, 1), False)
             Case Skills.Water
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Water_Stone, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Water_Stone, 1), False)
             Case Skills.Fire
 
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Fire_Stone, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Fire_Stone, 1), False)
             Case Skills.Ice
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Ice_Stone, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Ice_Stone, 1), False)
             Case Skills.Volt
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Volt_Stone, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Volt_Stone, 1), False)
             Case Skills.Wind
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Wind_Stone, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Wind_Stone, 1), False)
             Case Skills.Earth
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Earth_Stone, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Earth_Stone, 1), False)
             Case Skills.Transmit
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Venom, 1), False))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Venom, 1), False)
             Case Else
-                Return (True)
+                Return True
         End Select
     End Function
     ''' <summary>
@@ -362,24 +362,24 @@ Partial Public Class Isla
 
         Select Case S
             Case Skills.Bazooka
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Bazooka_Shell, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Bazooka_Shell, 1), True)
             Case Skills.Water
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Water_Stone, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Water_Stone, 1), True)
             Case Skills.Fire
 
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Fire_Stone, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Fire_Stone, 1), True)
             Case Skills.Ice
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Ice_Stone, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Ice_Stone, 1), True)
             Case Skills.Volt
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Volt_Stone, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Volt_Stone, 1), True)
             Case Skills.Wind
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Wind_Stone, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Wind_Stone, 1), True)
             Case Skills.Earth
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Earth_Stone, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Earth_Stone, 1), True)
             Case Skills.Transmit
-                Return (Mystuff.Has(New InvItemSlot(InvItemTypes.Venom, 1), True))
+                Return Mystuff.Has(New InvItemSlot(InvItemTypes.Venom, 1), True)
             Case Else
-                Return (True)
+                Return True
         End Select
     End Function
     ''' <summary>
