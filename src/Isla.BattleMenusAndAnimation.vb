@@ -133,14 +133,13 @@ Partial Public Class Isla : Inherits System.Windows.Forms.Form
     End Sub
     Private Sub ProcessBattlingEnemies()
         t += 1
-        ' The source outline blinks on ticks 10, ATKANIMLENGTH and 14, so changing ATKANIMLENGTH
-        ' moves the middle blink.
-        If t = 10 OrElse t = ATKANIMLENGTH OrElse t = 14 Then
+        ' The source outline blinks on ticks 10, 12 and 14.
+        If t = 10 OrElse t = 12 OrElse t = 14 Then
             ' Battlers(i) gives the X coordinate and Yof(i) the Y coordinate.
             GFX.DrawRectangle(HighlightPen, New Rectangle(New Point(Battlers(CurSource), Battlers.Yof(CurSource)), Monstrects(Battlers.PickFighter(CurSource).IDNumber - FIRSTENEMYIDNUM).Size))
         End If
-        ' The enemy acts only after CRITICALLENGTH ticks, and t restarts for the next one.
-        If t >= CRITICALLENGTH Then
+        ' The enemy acts only after 20 ticks, and t restarts for the next one.
+        If t >= 20 Then
             t = 0
             ' A pending counter-attack overrides every other way of choosing a target.
             If Battlers.PickFighter(CurSource).CounteringTarget > -1 Then
@@ -302,7 +301,7 @@ Partial Public Class Isla : Inherits System.Windows.Forms.Form
                 ' equals the target X, so the ball travels toward the target.
                 f = Battlers(CurTarget) + (AnimCycle - 5) * (Battlers(CurSource) - Battlers(CurTarget)) / (11 - 5)
                 h = k(0) * f * f + k(1) * f + k(2)
-                GFX.DrawLine(Pens.LightGray, Convert.ToSingle(f), Convert.ToSingle(h), Battlers(CurSource) + 8, Battlers.Yof(CurSource) + ATKANIMLENGTH)
+                GFX.DrawLine(Pens.LightGray, Convert.ToSingle(f), Convert.ToSingle(h), Battlers(CurSource) + 8, Battlers.Yof(CurSource) + 12)
                 GFX.FillEllipse(Brushes.SteelBlue, Convert.ToSingle(f) - 4, Convert.ToSingle(h) - 4, 8, 8)
             End If
             If AnimCycle = 5 Then
@@ -333,7 +332,7 @@ Partial Public Class Isla : Inherits System.Windows.Forms.Form
             ElseIf AnimCycle <= 10 AndAlso AnimCycle >= 5 Then
                 f = Battlers(CurTarget) + (AnimCycle - 5) * (Battlers(CurSource) - Battlers(CurTarget)) / (11 - 5)
                 h = k(0) * f * f + k(1) * f + k(2)
-                GFX.DrawLine(Pens.LightGray, Convert.ToSingle(f), Convert.ToSingle(h), Battlers(CurSource) + 8, Battlers.Yof(CurSource) + ATKANIMLENGTH)
+                GFX.DrawLine(Pens.LightGray, Convert.ToSingle(f), Convert.ToSingle(h), Battlers(CurSource) + 8, Battlers.Yof(CurSource) + 12)
                 GFX.FillEllipse(Brushes.MediumAquamarine, Convert.ToSingle(f) - 4, Convert.ToSingle(h) - 4, 8, 8)
             End If
             If AnimCycle = 5 Then

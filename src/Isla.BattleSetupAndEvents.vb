@@ -42,10 +42,6 @@ Partial Public Class Isla
         Battlers.PickFighter(9) = Nothing
         Battlers.PickFighter(10) = Nothing
         ' A BattleNumber outside 0 to 57 matches no Case, so slots 5 to 10 all stay Nothing.
-        ' Several Cases use named constants as plain numbers for an index or a coordinate.
-        ' Enemies(ATKANIMLENGTH) is Enemies(12), Enemies(FIRSTENEMYIDNUM) is Enemies(15),
-        ' Enemies(CRITICALLENGTH) is Enemies(20), and HRATIONRECOVER places a fighter at 200.
-        ' Editing any of those constants also changes these battles.
         Select Case BattleNumber
             Case 57
                 ' Every slot takes the result of Clone, not the shared Enemies entry, even when
@@ -67,55 +63,55 @@ Partial Public Class Isla
                 Battlers.SetPoint(8, 180, 230)
             Case 55
                 Battlers.PickFighter(5) = CType(Enemies(21), Fighter).Clone
-                Battlers.SetPoint(5, 80, HRATIONRECOVER)
+                Battlers.SetPoint(5, 80, 200)
                 Battlers.PickFighter(6) = CType(Enemies(16), Fighter).Clone
                 Battlers.SetPoint(6, 180, 180)
             Case 54
                 Battlers.PickFighter(5) = CType(Enemies(13), Fighter).Clone
                 Battlers.SetPoint(5, 130, 160)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(6, 60, 140)
-                Battlers.PickFighter(7) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(7) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(7, 60, 170)
-                Battlers.PickFighter(8) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(8, 60, HRATIONRECOVER)
+                Battlers.PickFighter(8) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(8, 60, 200)
             Case 53
-                Battlers.PickFighter(5) = CType(Enemies(CRITICALLENGTH), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(20), Fighter).Clone
                 Battlers.SetPoint(5, 130, 160)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(6, 60, 140)
-                Battlers.PickFighter(7) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(7) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(7, 60, 170)
-                Battlers.PickFighter(8) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(8, 60, HRATIONRECOVER)
+                Battlers.PickFighter(8) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(8, 60, 200)
             Case 52
-                Battlers.PickFighter(5) = CType(Enemies(CRITICALLENGTH), Fighter).Clone
-                Battlers.SetPoint(5, 130, HRATIONRECOVER)
-                Battlers.PickFighter(6) = CType(Enemies(CRITICALLENGTH), Fighter).Clone
-                Battlers.SetPoint(6, 190, HRATIONRECOVER)
+                Battlers.PickFighter(5) = CType(Enemies(20), Fighter).Clone
+                Battlers.SetPoint(5, 130, 200)
+                Battlers.PickFighter(6) = CType(Enemies(20), Fighter).Clone
+                Battlers.SetPoint(6, 190, 200)
             Case 51
-                Battlers.PickFighter(5) = CType(Enemies(CRITICALLENGTH), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(20), Fighter).Clone
                 Battlers.SetPoint(5, 80, 150)
-                Battlers.PickFighter(6) = CType(Enemies(CRITICALLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(20), Fighter).Clone
                 Battlers.SetPoint(6, 140, 190)
-                Battlers.PickFighter(7) = CType(Enemies(CRITICALLENGTH), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, 230)
+                Battlers.PickFighter(7) = CType(Enemies(20), Fighter).Clone
+                Battlers.SetPoint(7, 200, 230)
             Case 50
                 Battlers.PickFighter(5) = CType(Enemies(19), Fighter).Clone
-                Battlers.SetPoint(5, HRATIONRECOVER, SKLANIMLENGTH)
+                Battlers.SetPoint(5, 200, 100)
                 Battlers.PickFighter(6) = CType(Enemies(8), Fighter).Clone
-                Battlers.SetPoint(6, 250, HRATIONRECOVER)
+                Battlers.SetPoint(6, 250, 200)
                 Battlers.PickFighter(7) = CType(Enemies(8), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, HRATIONRECOVER)
+                Battlers.SetPoint(7, 200, 200)
                 Battlers.PickFighter(8) = CType(Enemies(8), Fighter).Clone
-                Battlers.SetPoint(8, 150, HRATIONRECOVER)
+                Battlers.SetPoint(8, 150, 200)
             Case 49
                 Battlers.PickFighter(5) = CType(Enemies(19), Fighter).Clone
-                Battlers.SetPoint(5, SKLANIMLENGTH, HRATIONRECOVER)
+                Battlers.SetPoint(5, 100, 200)
             Case 48
                 Battlers.PickFighter(5) = CType(Enemies(17), Fighter).Clone
                 Battlers.SetPoint(5, 190, 190)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(6, 240, 210)
                 Battlers.PickFighter(7) = CType(Enemies(16), Fighter).Clone
                 Battlers.SetPoint(7, 110, 220)
@@ -127,31 +123,31 @@ Partial Public Class Isla
             Case 46
                 Battlers.PickFighter(5) = CType(Enemies(18), Fighter).Clone
                 Battlers.SetPoint(5, 170, 220)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(6, 240, 190)
-                Battlers.PickFighter(7) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(7) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(7, 240, 230)
-                Battlers.PickFighter(8) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(8) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(8, 240, 270)
             Case 45
                 Battlers.PickFighter(5) = CType(Enemies(18), Fighter).Clone
                 Battlers.SetPoint(5, 170, 180)
                 Battlers.PickFighter(6) = CType(Enemies(18), Fighter).Clone
-                Battlers.SetPoint(6, 170, HALFWIDTH)
+                Battlers.SetPoint(6, 170, 280)
             Case 44
                 ' This is the only layout besides battle 32 that fills all six enemy slots. It
                 ' sets two rows of three, 50 apart across at y 236 and y 156.
-                Battlers.PickFighter(5) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(5, 140, 236)
-                Battlers.PickFighter(6) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(6, 190, 236)
-                Battlers.PickFighter(7) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(7) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(7, 240, 236)
-                Battlers.PickFighter(8) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(8) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(8, 140, 156)
-                Battlers.PickFighter(9) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(9) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(9, 190, 156)
-                Battlers.PickFighter(10) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(10) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(10, 240, 156)
             Case 43
                 Battlers.PickFighter(5) = CType(Enemies(16), Fighter).Clone
@@ -162,7 +158,7 @@ Partial Public Class Isla
                 Battlers.PickFighter(5) = CType(Enemies(14), Fighter).Clone
                 Battlers.SetPoint(5, 60, 128)
                 Battlers.PickFighter(6) = CType(Enemies(14), Fighter).Clone
-                Battlers.SetPoint(6, SKLANIMLENGTH, 132)
+                Battlers.SetPoint(6, 100, 132)
                 Battlers.PickFighter(7) = CType(Enemies(14), Fighter).Clone
                 Battlers.SetPoint(7, 140, 128)
                 Battlers.PickFighter(8) = CType(Enemies(14), Fighter).Clone
@@ -171,103 +167,102 @@ Partial Public Class Isla
                 Battlers.SetPoint(9, 220, 128)
             Case 41
                 Battlers.PickFighter(5) = CType(Enemies(18), Fighter).Clone
-                Battlers.SetPoint(5, 40, HRATIONRECOVER)
+                Battlers.SetPoint(5, 40, 200)
                 Battlers.PickFighter(6) = CType(Enemies(17), Fighter).Clone
-                Battlers.SetPoint(6, 120, HRATIONRECOVER)
+                Battlers.SetPoint(6, 120, 200)
                 Battlers.PickFighter(7) = CType(Enemies(18), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, HRATIONRECOVER)
+                Battlers.SetPoint(7, 200, 200)
             Case 40
-                Battlers.PickFighter(5) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(5, 140, 160)
                 Battlers.PickFighter(6) = CType(Enemies(9), Fighter).Clone
-                Battlers.SetPoint(6, SKLANIMLENGTH, 240)
+                Battlers.SetPoint(6, 100, 240)
                 Battlers.PickFighter(7) = CType(Enemies(9), Fighter).Clone
                 Battlers.SetPoint(7, 150, 240)
                 Battlers.PickFighter(8) = CType(Enemies(9), Fighter).Clone
-                Battlers.SetPoint(8, HRATIONRECOVER, 240)
+                Battlers.SetPoint(8, 200, 240)
             Case 39
                 Battlers.PickFighter(5) = CType(Enemies(16), Fighter).Clone
                 Battlers.SetPoint(5, 60, 240)
             Case 38
-                Battlers.PickFighter(5) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
-                ' NUMEVENTS here only supplies the y value 256.
-                Battlers.SetPoint(5, 140, NUMEVENTS)
+                Battlers.PickFighter(5) = CType(Enemies(15), Fighter).Clone
+                Battlers.SetPoint(5, 140, 256)
                 Battlers.PickFighter(6) = CType(Enemies(7), Fighter).Clone
                 Battlers.SetPoint(6, 80, 178)
                 Battlers.PickFighter(7) = CType(Enemies(7), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, 178)
+                Battlers.SetPoint(7, 200, 178)
             Case 37
-                Battlers.PickFighter(5) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(5, 140, 236)
-                Battlers.PickFighter(6) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(6, 190, 236)
-                Battlers.PickFighter(7) = CType(Enemies(FIRSTENEMYIDNUM), Fighter).Clone
+                Battlers.PickFighter(7) = CType(Enemies(15), Fighter).Clone
                 Battlers.SetPoint(7, 240, 236)
             Case 36
                 Battlers.PickFighter(5) = CType(Enemies(14), Fighter).Clone
                 Battlers.SetPoint(5, 120, 128)
                 Battlers.PickFighter(6) = CType(Enemies(0), Fighter).Clone
-                Battlers.SetPoint(6, 80, HRATIONRECOVER)
+                Battlers.SetPoint(6, 80, 200)
                 Battlers.PickFighter(7) = CType(Enemies(0), Fighter).Clone
                 Battlers.SetPoint(7, 140, 170)
                 Battlers.PickFighter(8) = CType(Enemies(0), Fighter).Clone
                 Battlers.SetPoint(8, 140, 230)
                 Battlers.PickFighter(9) = CType(Enemies(0), Fighter).Clone
-                Battlers.SetPoint(9, HRATIONRECOVER, HRATIONRECOVER)
+                Battlers.SetPoint(9, 200, 200)
             Case 35
                 Battlers.PickFighter(5) = CType(Enemies(14), Fighter).Clone
                 Battlers.SetPoint(5, 150, 130)
                 Battlers.PickFighter(6) = CType(Enemies(4), Fighter).Clone
                 Battlers.SetPoint(6, 120, 220)
                 Battlers.PickFighter(7) = CType(Enemies(4), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, 230)
+                Battlers.SetPoint(7, 200, 230)
             Case 34
                 Battlers.PickFighter(5) = CType(Enemies(13), Fighter).Clone
-                Battlers.SetPoint(5, 130, HRATIONRECOVER)
+                Battlers.SetPoint(5, 130, 200)
                 Battlers.PickFighter(6) = CType(Enemies(13), Fighter).Clone
-                Battlers.SetPoint(6, 190, HRATIONRECOVER)
+                Battlers.SetPoint(6, 190, 200)
             Case 33
                 Battlers.PickFighter(5) = CType(Enemies(13), Fighter).Clone
                 Battlers.SetPoint(5, 80, 150)
                 Battlers.PickFighter(6) = CType(Enemies(13), Fighter).Clone
                 Battlers.SetPoint(6, 140, 190)
                 Battlers.PickFighter(7) = CType(Enemies(13), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, 230)
+                Battlers.SetPoint(7, 200, 230)
             Case 32
                 ' Six copies of Enemies(12) form a ring around (200,222), using x 176, 200 and 224
                 ' and y 180 to 246.
-                Battlers.PickFighter(5) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(5, HRATIONRECOVER, 180)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(5, 200, 180)
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(6, 176, 198)
-                Battlers.PickFighter(7) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(7) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(7, 176, 228)
-                Battlers.PickFighter(8) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(8, HRATIONRECOVER, 246)
-                Battlers.PickFighter(9) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(8) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(8, 200, 246)
+                Battlers.PickFighter(9) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(9, 224, 228)
-                Battlers.PickFighter(10) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(10) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(10, 224, 198)
             Case 31
-                Battlers.PickFighter(5) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(5) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(5, 140, 190)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(6, 140, 250)
-                Battlers.PickFighter(7) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(7, HRATIONRECOVER, 190)
-                Battlers.PickFighter(8) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(8, HRATIONRECOVER, 250)
+                Battlers.PickFighter(7) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(7, 200, 190)
+                Battlers.PickFighter(8) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(8, 200, 250)
             Case 30
                 Battlers.PickFighter(5) = CType(Enemies(6), Fighter).Clone
                 Battlers.SetPoint(5, 180, 180)
                 Battlers.PickFighter(6) = CType(Enemies(1), Fighter).Clone
-                ' HALFHEIGHT supplies y 216 for a row of three spaced 50 apart, at x 130, 180 and
-                ' 230. Battle 22 uses the same row.
-                Battlers.SetPoint(6, 130, HALFHEIGHT)
+                ' A row of three at y 216, spaced 50 apart at x 130, 180 and 230. Battle 22 uses
+                ' the same row.
+                Battlers.SetPoint(6, 130, 216)
                 Battlers.PickFighter(7) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(7, 180, HALFHEIGHT)
+                Battlers.SetPoint(7, 180, 216)
                 Battlers.PickFighter(8) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(8, 230, HALFHEIGHT)
+                Battlers.SetPoint(8, 230, 216)
             Case 29
                 Battlers.PickFighter(5) = CType(Enemies(11), Fighter).Clone
                 Battlers.SetPoint(5, 208, 170)
@@ -278,8 +273,8 @@ Partial Public Class Isla
                 Battlers.PickFighter(8) = CType(Enemies(9), Fighter).Clone
                 Battlers.SetPoint(8, 88, 240)
             Case 28
-                Battlers.PickFighter(5) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(5, 150, HRATIONRECOVER)
+                Battlers.PickFighter(5) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(5, 150, 200)
                 Battlers.PickFighter(6) = CType(Enemies(4), Fighter).Clone
                 Battlers.SetPoint(6, 180, 230)
                 Battlers.PickFighter(7) = CType(Enemies(8), Fighter).Clone
@@ -287,15 +282,15 @@ Partial Public Class Isla
             Case 27
                 Battlers.PickFighter(5) = CType(Enemies(1), Fighter).Clone
                 Battlers.SetPoint(5, 175, 220)
-                Battlers.PickFighter(6) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
-                Battlers.SetPoint(6, HRATIONRECOVER, 270)
-                Battlers.PickFighter(7) = CType(Enemies(ATKANIMLENGTH), Fighter).Clone
+                Battlers.PickFighter(6) = CType(Enemies(12), Fighter).Clone
+                Battlers.SetPoint(6, 200, 270)
+                Battlers.PickFighter(7) = CType(Enemies(12), Fighter).Clone
                 Battlers.SetPoint(7, 150, 270)
             Case 26
                 Battlers.PickFighter(5) = CType(Enemies(11), Fighter).Clone
                 Battlers.SetPoint(5, 160, 240)
                 Battlers.PickFighter(6) = CType(Enemies(9), Fighter).Clone
-                Battlers.SetPoint(6, HRATIONRECOVER, 240)
+                Battlers.SetPoint(6, 200, 240)
                 Battlers.PickFighter(7) = CType(Enemies(7), Fighter).Clone
                 Battlers.SetPoint(7, 250, 170)
             Case 25
@@ -310,18 +305,18 @@ Partial Public Class Isla
                 Battlers.PickFighter(5) = CType(Enemies(8), Fighter).Clone
                 Battlers.SetPoint(5, 140, 160)
                 Battlers.PickFighter(6) = CType(Enemies(8), Fighter).Clone
-                Battlers.SetPoint(6, HRATIONRECOVER, 190)
+                Battlers.SetPoint(6, 200, 190)
                 Battlers.PickFighter(7) = CType(Enemies(8), Fighter).Clone
                 Battlers.SetPoint(7, 140, 220)
             Case 22
                 Battlers.PickFighter(5) = CType(Enemies(10), Fighter).Clone
                 Battlers.SetPoint(5, 180, 180)
                 Battlers.PickFighter(6) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(6, 130, HALFHEIGHT)
+                Battlers.SetPoint(6, 130, 216)
                 Battlers.PickFighter(7) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(7, 180, HALFHEIGHT)
+                Battlers.SetPoint(7, 180, 216)
                 Battlers.PickFighter(8) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(8, 230, HALFHEIGHT)
+                Battlers.SetPoint(8, 230, 216)
             Case 21
                 Battlers.PickFighter(5) = CType(Enemies(6), Fighter).Clone
                 Battlers.SetPoint(5, 220, 160)
@@ -329,7 +324,7 @@ Partial Public Class Isla
                 Battlers.SetPoint(6, 180, 240)
             Case 20
                 Battlers.PickFighter(5) = CType(Enemies(3), Fighter).Clone
-                Battlers.SetPoint(5, SKLANIMLENGTH, 160)
+                Battlers.SetPoint(5, 100, 160)
                 Battlers.PickFighter(6) = CType(Enemies(7), Fighter).Clone
                 Battlers.SetPoint(6, 190, 180)
             Case 19
@@ -367,7 +362,7 @@ Partial Public Class Isla
                 Battlers.PickFighter(5) = CType(Enemies(9), Fighter).Clone
                 Battlers.SetPoint(5, 150, 225)
                 Battlers.PickFighter(6) = CType(Enemies(9), Fighter).Clone
-                Battlers.SetPoint(6, HRATIONRECOVER, 225)
+                Battlers.SetPoint(6, 200, 225)
             Case 13
                 Battlers.PickFighter(5) = CType(Enemies(5), Fighter).Clone
                 Battlers.SetPoint(5, 230, 180)
@@ -377,9 +372,9 @@ Partial Public Class Isla
                 Battlers.SetPoint(7, 290, 300)
             Case 12
                 Battlers.PickFighter(5) = CType(Enemies(3), Fighter).Clone
-                Battlers.SetPoint(5, 120, HRATIONRECOVER)
+                Battlers.SetPoint(5, 120, 200)
                 Battlers.PickFighter(6) = CType(Enemies(3), Fighter).Clone
-                Battlers.SetPoint(6, HRATIONRECOVER, 210)
+                Battlers.SetPoint(6, 200, 210)
             Case 11
                 Battlers.PickFighter(5) = CType(Enemies(3), Fighter).Clone
                 Battlers.SetPoint(5, 250, 225)
@@ -397,7 +392,7 @@ Partial Public Class Isla
                 Battlers.SetPoint(6, 145, 220)
             Case 8
                 Battlers.PickFighter(5) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(5, SKLANIMLENGTH, HRATIONRECOVER)
+                Battlers.SetPoint(5, 100, 200)
                 Battlers.PickFighter(6) = CType(Enemies(1), Fighter).Clone
                 Battlers.SetPoint(6, 145, 220)
                 Battlers.PickFighter(7) = CType(Enemies(0), Fighter).Clone
@@ -406,7 +401,7 @@ Partial Public Class Isla
                 Battlers.SetPoint(8, 195, 220)
             Case 7
                 Battlers.PickFighter(5) = CType(Enemies(1), Fighter).Clone
-                Battlers.SetPoint(5, SKLANIMLENGTH, HRATIONRECOVER)
+                Battlers.SetPoint(5, 100, 200)
                 Battlers.PickFighter(6) = CType(Enemies(1), Fighter).Clone
                 Battlers.SetPoint(6, 145, 220)
                 Battlers.PickFighter(7) = CType(Enemies(1), Fighter).Clone
@@ -420,7 +415,7 @@ Partial Public Class Isla
                 Battlers.PickFighter(5) = CType(Enemies(0), Fighter).Clone
                 Battlers.SetPoint(5, 90, 270)
                 Battlers.PickFighter(6) = CType(Enemies(0), Fighter).Clone
-                Battlers.SetPoint(6, 110, HRATIONRECOVER)
+                Battlers.SetPoint(6, 110, 200)
                 Battlers.PickFighter(7) = CType(Enemies(0), Fighter).Clone
                 Battlers.SetPoint(7, 120, 290)
                 Battlers.PickFighter(8) = CType(Enemies(0), Fighter).Clone
@@ -441,7 +436,7 @@ Partial Public Class Isla
                 Battlers.PickFighter(5) = CType(Enemies(1), Fighter).Clone
                 Battlers.SetPoint(5, 175, 220)
                 Battlers.PickFighter(6) = CType(Enemies(0), Fighter).Clone
-                Battlers.SetPoint(6, HRATIONRECOVER, 270)
+                Battlers.SetPoint(6, 200, 270)
                 Battlers.PickFighter(7) = CType(Enemies(0), Fighter).Clone
                 Battlers.SetPoint(7, 150, 270)
             Case 1

@@ -16,15 +16,13 @@ Partial Public Class Isla
         MusicPath = Application.StartupPath
 
         ' One source rectangle per enemy record, 23 in all, matching FIRSTENEMYIDNUM to
-        ' LASTENEMYIDNUM (37 - 15 + 1 = 23). Some sizes reuse TILESY, RUNPROMPTSPEED and
-        ' LASTENEMYIDNUM as plain numbers, so changing those constants also changes these
-        ' rectangles.
-        Monstrects = {New Rectangle(0, 0, 16, 16), New Rectangle(0, 16, TILESY, TILESY), New Rectangle(0, 43, 21, 22), _
+        ' LASTENEMYIDNUM (37 - 15 + 1 = 23).
+        Monstrects = {New Rectangle(0, 0, 16, 16), New Rectangle(0, 16, 27, 27), New Rectangle(0, 43, 21, 22), _
             New Rectangle(0, 65, 48, 34), New Rectangle(0 + 42, 43, 17, 18), New Rectangle(0, 99, 53, 41), New Rectangle(0 + 54, 0, 46, 41), New Rectangle(0 + 76, 43, 16, 19), _
-            New Rectangle(0, 140, 32, 32), New Rectangle(0 + 64, 140, 41, 29), New Rectangle(0 + 106, 108, LASTENEMYIDNUM, 31), New Rectangle(0 + 96, 62, 36, 26), _
-            New Rectangle(0, 172, 17, 19), New Rectangle(0, 198, RUNPROMPTSPEED, 34), New Rectangle(34, 173, 26, 25), New Rectangle(0 + 86, 169, 33, 23), _
+            New Rectangle(0, 140, 32, 32), New Rectangle(0 + 64, 140, 41, 29), New Rectangle(0 + 106, 108, 37, 31), New Rectangle(0 + 96, 62, 36, 26), _
+            New Rectangle(0, 172, 17, 19), New Rectangle(0, 198, 30, 34), New Rectangle(34, 173, 26, 25), New Rectangle(0 + 86, 169, 33, 23), _
             New Rectangle(0 + 152, 139, 57, 34), New Rectangle(0 + 146, 0, 48, 49), New Rectangle(0 + 168, 49, 32, 32), New Rectangle(0, 232, 61, 36), _
-            New Rectangle(0 + 60, 198, RUNPROMPTSPEED, 34), New Rectangle(0 + 242, 0, 16, RUNPROMPTSPEED), New Rectangle(0 + 274, 0, 138, 138)}
+            New Rectangle(0 + 60, 198, 30, 34), New Rectangle(0 + 242, 0, 16, 30), New Rectangle(0 + 274, 0, 138, 138)}
 
         Mapmusic = MusicPath & "\Antemano.mid"
 

@@ -18,10 +18,10 @@ Partial Public Class Isla
                 Walk = 0
                 Run = 0
                 If Evynts.Get(7) Then
-                    EventCounter = TILESY
+                    EventCounter = 27
                 End If
             Case Is = 2
-                Guard = New TileBasisFormat.MapCursor(11, 10, NUMEVENTS, Self.Boundary, 22, 57)
+                Guard = New TileBasisFormat.MapCursor(11, 10, 256, Self.Boundary, 22, 57)
                 Occupants.Add(Guard)
                 Caption = New String() {"???: Heh heh heh."}
                 PresentMap()
@@ -159,7 +159,7 @@ Partial Public Class Isla
             Case Is = 2
                 ' Remove is False, so the key stays in the inventory.
                 If Mystuff.Has(New InvItemSlot(InvItemTypes.Gaselier_Dam_Key, 1), False) Then
-                    Map(25, FIRSTENEMYIDNUM) = TileBasisFormat.OverworldTileSet.XWind_Outdoors_Locked_Wooden_Door
+                    Map(25, 15) = TileBasisFormat.OverworldTileSet.XWind_Outdoors_Locked_Wooden_Door
                     Caption = New String() {"Great, this key unlocks the door!", "Let's go in!"}
                 Else
                     Caption = New String() {"Hmph - it's locked.", "I need to find a key."}

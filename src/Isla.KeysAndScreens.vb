@@ -218,10 +218,8 @@ Partial Public Class Isla
             ' aa is a frame counter advanced once per call. Only the listed frames draw; the rest
             ' just count.
             Select Case (aa)
-                ' ATKANIMLENGTH (12) and CRITICALLENGTH (20) act here only as frame numbers, so
-                ' changing those constants shifts this fade. Black turns to cyan: frame 56 gives
-                ' 0,224,224.
-                Case 0, 4, 8, ATKANIMLENGTH, 16, CRITICALLENGTH, 24, 28, 32, 36, 40, 44, 48, 52, 56
+                ' Black turns to cyan: frame 56 gives 0,224,224.
+                Case 0, 4, 8, 12, 16, 20, 24, 28, 32, 36, 40, 44, 48, 52, 56
                     Darkener.Color = Color.FromArgb(0, aa << 2, aa << 2)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                 Case 64
@@ -244,13 +242,12 @@ Partial Public Class Isla
                     ' the globe. A frame outside this range puts alpha outside 0..255, and
                     ' FromArgb throws.
                     Darkener.Color = Color.FromArgb(1439 - (aa << 2), Color.Black)
-                    ' SKLANIMLENGTH is used here only as the x position 100.
-                    GFX.DrawImageUnscaled(Globepic, SKLANIMLENGTH, 50)
+                    GFX.DrawImageUnscaled(Globepic, 100, 50)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                     GFX.DrawString("August 19, 1989.", Me.Font, Brushes.White, 150, 100)
                     GFX.DrawString("Antemano, a town in the country of Beregen, in the Southern Hemisphere.", Me.Font, Brushes.White, New RectangleF(150, 115, 300, 180))
                 Case 356
-                    GFX.DrawImageUnscaled(Globepic, SKLANIMLENGTH, 50)
+                    GFX.DrawImageUnscaled(Globepic, 100, 50)
                 Case 380
                     ' The circle and the cross both center on 259,302.
                     GFX.DrawEllipse(Pens.Red, New Rectangle(255, 298, 8, 8))
@@ -258,11 +255,11 @@ Partial Public Class Isla
                     GFX.DrawLine(Pens.Orange, 259, 304, 259, 309)
                     GFX.DrawLine(Pens.Orange, 252, 302, 257, 302)
                     GFX.DrawLine(Pens.Orange, 261, 302, 266, 302)
-                ' FULLHEIGHT (432) acts here as a frame number. Alpha 4*aa - 1680 rises from 0 at
-                ' frame 420 to 224 at frame 476, fading the globe out.
-                Case 420, 424, 428, FULLHEIGHT, 436, 440, 444, 448, 452, 456, 460, 464, 468, 472, 476
+                ' Alpha 4*aa - 1680 rises from 0 at frame 420 to 224 at frame 476, fading the globe
+                ' out.
+                Case 420, 424, 428, 432, 436, 440, 444, 448, 452, 456, 460, 464, 468, 472, 476
                     Darkener.Color = Color.FromArgb((aa << 2) - 1680, Color.Black)
-                    GFX.DrawImageUnscaled(Globepic, SKLANIMLENGTH, 50)
+                    GFX.DrawImageUnscaled(Globepic, 100, 50)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                     GFX.DrawEllipse(Pens.Red, New Rectangle(255, 298, 8, 8))
                     GFX.DrawLine(Pens.Orange, 259, 295, 259, 300)
@@ -289,7 +286,7 @@ Partial Public Class Isla
             ' ab counts frames like aa. Loading, starting the thread and joining it must stay in
             ' this order at frames 48, 50 and 56.
             Select Case (ab)
-                Case 0, 4, 8, ATKANIMLENGTH, 16, CRITICALLENGTH, 24, 28
+                Case 0, 4, 8, 12, 16, 20, 24, 28
                     ' Alpha 16 + 8*ab darkens from 16 at frame 0 to 240 at frame 28.
                     Darkener.Color = Color.FromArgb(16 + (ab << 3), Color.Black)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
@@ -479,11 +476,11 @@ Partial Public Class Isla
         ' an Evynts bit fire only while that bit is clear.
         If MapID = 48 AndAlso Self.XLocation = 3 AndAlso Not Evynts.Get(1) Then
             ActiveEvent = 4
-        ElseIf MapID = 26 AndAlso Self.XLocation = ATKANIMLENGTH AndAlso Progress = 0 Then
+        ElseIf MapID = 26 AndAlso Self.XLocation = 12 AndAlso Progress = 0 Then
             ActiveEvent = 6
-        ElseIf MapID = 22 AndAlso Self.XLocation = ATKANIMLENGTH AndAlso Progress <= SKLANIMLENGTH Then
+        ElseIf MapID = 22 AndAlso Self.XLocation = 12 AndAlso Progress <= 100 Then
             ActiveEvent = 6
-        ElseIf MapID = 40 AndAlso Self.YLocation = 26 AndAlso Progress <= SKLANIMLENGTH Then
+        ElseIf MapID = 40 AndAlso Self.YLocation = 26 AndAlso Progress <= 100 Then
             ActiveEvent = 6
         ElseIf MapID = 57 AndAlso Self.XLocation = 4 AndAlso Self.YLocation < 4 AndAlso Progress = 1 Then
             ActiveEvent = 7
@@ -491,7 +488,7 @@ Partial Public Class Isla
             ActiveEvent = 11
         ElseIf MapID = 144 AndAlso Self.XLocation = 9 AndAlso Not Evynts.Get(5) Then
             ActiveEvent = 13
-        ElseIf MapID = 144 AndAlso (Self.XLocation = 6 OrElse Self.XLocation = ATKANIMLENGTH) AndAlso Not Evynts.Get(6) AndAlso Evynts.Get(5) Then
+        ElseIf MapID = 144 AndAlso (Self.XLocation = 6 OrElse Self.XLocation = 12) AndAlso Not Evynts.Get(6) AndAlso Evynts.Get(5) Then
             ActiveEvent = 14
         ElseIf MapID = 145 AndAlso Self.YLocation = 7 AndAlso Not Evynts.Get(7) Then 'Should be 99 % of the way working when complete.
             ActiveEvent = 15

@@ -108,7 +108,7 @@ Partial Public Class Isla
                 Else
                     GFX.DrawImage(Tileset, mape.XLocation << 4, mape.YLocation << 4, New Rectangle(6 * 16, 13 * 16, 16, 16), GraphicsUnit.Pixel)
                 End If
-            ElseIf mape.Data = TILESX Then 'Chest
+            ElseIf mape.Data = 35 Then 'Chest
                 If Chests(mape.Setting1) = True Then
                     GFX.DrawImage(Tileset, mape.XLocation << 4, mape.YLocation << 4, New Rectangle(7 * 16, 13 * 16, 16, 16), GraphicsUnit.Pixel)
                 Else
@@ -120,13 +120,13 @@ Partial Public Class Isla
                 Else
                     GFX.DrawImage(Tileset, mape.XLocation << 4, mape.YLocation << 4, New Rectangle(10 * 16, 13 * 16, 16, 16), GraphicsUnit.Pixel)
                 End If
-            ElseIf mape.Data = LASTENEMYIDNUM Then 'Chest
+            ElseIf mape.Data = 37 Then 'Chest
                 If Chests(mape.Setting1) = True Then
                     GFX.DrawImage(Tileset, mape.XLocation << 4, mape.YLocation << 4, New Rectangle(11 * 16, 13 * 16, 16, 16), GraphicsUnit.Pixel)
                 Else
                     GFX.DrawImage(Tileset, mape.XLocation << 4, mape.YLocation << 4, New Rectangle(12 * 16, 13 * 16, 16, 16), GraphicsUnit.Pixel)
                 End If
-            ElseIf mape.Data >= NUMEVENTS Then 'Custom Event 
+            ElseIf mape.Data >= 256 Then 'Custom Event 
                 If Charmove = True Then
                     ' CharID is reused as a move code here. 0 to 3 is a direction and 4 or more
                     ' means stand.
@@ -261,7 +261,7 @@ Partial Public Class Isla
                     GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 10, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 10 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 20
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * ATKANIMLENGTH, (Self.YLocation << 4) + (n.TY - Self.YLocation) * ATKANIMLENGTH - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 12, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 12 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 22
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                     GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 14, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 14 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
@@ -300,7 +300,7 @@ Partial Public Class Isla
                     ElseIf MapID = 61 AndAlso Progress = 1 Then
                         ActiveEvent = 10
                     ElseIf MapID = 98 AndAlso Progress = 3 AndAlso Mystuff.Has(New InvItemSlot(InvItemTypes.Metal_Box, 1), False) Then
-                        ActiveEvent = ATKANIMLENGTH
+                        ActiveEvent = 12
                     End If
             End Select
         End If
@@ -315,10 +315,10 @@ Partial Public Class Isla
             ' again over the darkness.
             If IsNight AndAlso Map.Width = TILESX AndAlso Map.Height = TILESY Then
                 MapGFX.FillRectangle(NightBrush, New Rectangle(New Point(0, 0), MapPic.Size))
-                Map.DrawSpecificTileOfMap16(MapGFX, Tileset, TILESX)
+                Map.DrawSpecificTileOfMap16(MapGFX, Tileset, 35)
             ElseIf MapID >= 124 AndAlso MapID <= 130 AndAlso Map.Width < TILESX AndAlso Progress = 4 Then 'Volcano apparently greases each map in the game with darkness but when it comes to cutscenes on small platforms it fails because the maps are so small.
                 MapGFX.FillRectangle(NightBrush, New Rectangle(New Point(0, 0), MapPic.Size))
-                Map.DrawSpecificTileOfMap16(MapGFX, Tileset, TILESX)
+                Map.DrawSpecificTileOfMap16(MapGFX, Tileset, 35)
             End If
         End SyncLock
     End Sub
@@ -334,7 +334,7 @@ Partial Public Class Isla
 
     Private Sub FilenamePromptScreen()
         MapScreen(False)
-        DrawStylizedBox(SKLANIMLENGTH, SKLANIMLENGTH, 460, HRATIONRECOVER)
+        DrawStylizedBox(100, 100, 460, 200)
         GFX.DrawString("Please specify your filename.", Me.Font, DfltBrsh, 115.0F, 110.0F)
         GFX.DrawString("Backspace to clear last letter, Delete to clear entire filename.", Me.Font, DfltBrsh, 115.0F, 125.0F)
         ' PromptScreen values other than 1 and 2 show no warning line.

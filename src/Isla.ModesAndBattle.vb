@@ -39,7 +39,7 @@ Partial Public Class Isla
         ' 276.
         DrawStylizedBox("You have received " & AccumExp.ToString & _
          " Exp. points and " & AccumGold.ToString & " UI.", DfltBrsh, _
-         SKLANIMLENGTH, HRATIONRECOVER, 460, HALFWIDTH)
+         100, 200, 460, 280)
 
         'What was formerly Mystats path without herodamage matrix.
         Dim J As Integer
@@ -57,7 +57,7 @@ Partial Public Class Isla
                 If Battlers.HasJustLeveled(J) Then
                     'A square around (Battlers.Xof(J), Battlers.Yof(J)), 66px wide, 24 tall.
                     GFX.FillRectangle(SkyBrush, Battlers.Xof(J) - 16, Battlers.Yof(J) - 24, 66, 24)
-                    GFX.FillRectangle(MetallicBrush, Battlers.Xof(J) - 10, Battlers.Yof(J) - 18, 54, ATKANIMLENGTH)
+                    GFX.FillRectangle(MetallicBrush, Battlers.Xof(J) - 10, Battlers.Yof(J) - 18, 54, 12)
                     GFX.DrawString("Level " & Battlers.PickFighter(J).Level.ToString, Me.Font, _
                      ImptBrsh, Battlers.Xof(J) - 10, Battlers.Yof(J) - 18)
                 End If
@@ -97,7 +97,7 @@ Partial Public Class Isla
             Darkener.Color = Color.FromArgb(96, Color.Black)
         ElseIf DefeatFramesPassed = 40 Then
             Darkener.Color = Color.FromArgb(64, Color.Black)
-        ElseIf DefeatFramesPassed = CRITICALLENGTH Then
+        ElseIf DefeatFramesPassed = 20 Then
             Darkener.Color = Color.FromArgb(32, Color.Black)
         ElseIf DefeatFramesPassed = 1 Then
             Darkener.Color = Color.Transparent
@@ -125,7 +125,7 @@ Partial Public Class Isla
                 DrawBattleScreenBoxes()
                 DrawStylizedBox("You have received " & AccumExp.ToString & _
                  " Exp. points and " & AccumGold.ToString & " Ui.", DfltBrsh, _
-                 SKLANIMLENGTH, HRATIONRECOVER, 460, HALFWIDTH)
+                 100, 200, 460, 280)
 
                 'What was formerly Mystats path without herodamage matrix.
                 For Selector = 1 To 4
@@ -145,7 +145,7 @@ Partial Public Class Isla
                             GFX.FillRectangle(SkyBrush, Battlers.Xof(Selector) - 16, _
                              Battlers.Yof(Selector) - 24, 66, 24)
                             GFX.FillRectangle(MetallicBrush, Battlers.Xof(Selector) - 10, _
-                             Battlers.Yof(Selector) - 18, 54, ATKANIMLENGTH)
+                             Battlers.Yof(Selector) - 18, 54, 12)
                             GFX.DrawString("Level " & Battlers.PickFighter(Selector).Level.ToString, _
                              Me.Font, ImptBrsh, Battlers.Xof(Selector) - 10, _
                              Battlers.Yof(Selector) - 18)
@@ -230,7 +230,7 @@ Partial Public Class Isla
             Return (Battlers.Yof(Cur) + (Monstrects(Battlers.PickFighter(Cur).IDNumber - _
              FIRSTENEMYIDNUM).Height >> 1))
         Else
-            Return (Battlers.Yof(Cur) + ATKANIMLENGTH)
+            Return (Battlers.Yof(Cur) + 12)
         End If
     End Function
     Private Sub Occupants_Collision(ByVal sender As Object, ByVal e As Island.TileBasisFormat.CursorCollisionEventArgs) _
@@ -239,9 +239,9 @@ Partial Public Class Isla
         'Possibly this can be factored out, calling from both places
         Dim Collidee As TileBasisFormat.MapCursor = Occupants(e.CollideeIndex, False)
         Dim Collider As TileBasisFormat.MapCursor = Occupants(e.ColliderIndex, False)
-        ' Cursor Data ranges decide what a meeting is: 64 to 255 is talk, 32 to LASTENEMYIDNUM is
+        ' Cursor Data ranges decide what a meeting is: 64 to 255 is talk, 32 to 37 is
         ' a chest, and above 255 is a battle. Data below 4 marks the player's cursor. Since 64 to
-        ' 255 is tested first, the NUMEVENTS branch only ever sees values above 255.
+        ' 255 is tested first, the last branch only ever sees values above 255.
         If Collidee.Data >= 64 And Collidee.Data <= 255 Then
             If Collider.Data < 4 Then
                 Caption = GetDialogue(MapID, Collidee.Data)
@@ -254,7 +254,7 @@ Partial Public Class Isla
                 Walk = 0
                 Run = 0
             End If
-        ElseIf Collidee.Data >= 32 AndAlso Collidee.Data <= LASTENEMYIDNUM AndAlso Collider.Data < 4 Then
+        ElseIf Collidee.Data >= 32 AndAlso Collidee.Data <= 37 AndAlso Collider.Data < 4 Then
             Collider.Move(TileBasisFormat.TileLocation.AboutFace(Collider.Heading))
             Collider.Heading = TileBasisFormat.TileLocation.AboutFace(Collider.Heading)
             Walk = 0
@@ -266,7 +266,7 @@ Partial Public Class Isla
                 Mystuff.Add(New InvItemSlot(Collidee.Setting2, 1))
                 Chests(Collidee.Setting1) = True
             End If
-        ElseIf Collidee.Data >= NUMEVENTS AndAlso Collider.Data < 4 Then
+        ElseIf Collidee.Data >= 256 AndAlso Collider.Data < 4 Then
             ' Musicpos keeps the value returned when the battle music starts, and ReturnToMap
             ' passes it back when the map music resumes.
             Musicpos = Boombox.PlayMusic(MusicPath & "\Aerodynamic.mid")
@@ -381,7 +381,7 @@ Partial Public Class Isla
         Dim Extra As Integer
         ' Speedlist first serves as the sort-key buffer. Afterwards it is replaced by slot
         ' numbers, which is what NextSpeedyFighter and TestRun read.
-        ReDim Speedlist(CRITICALLENGTH - 1)
+        ReDim Speedlist(19)
         For Inc = 1 To 10
             If Battlers.PickFighter(Inc) IsNot Nothing AndAlso Not _
              Battlers.PickFighter(Inc).KnockedOut Then
@@ -624,7 +624,7 @@ Partial Public Class Isla
         GFX.FillRectangle(SkyBrush, Rectangle.FromLTRB(L, T, R, B))
         GFX.FillRectangle(MetallicBrush, Rectangle.FromLTRB(L + 6, T + 6, R - 6, B - 6))
         ' The text sits 8 px in from the sides and 10 px in from the top and bottom.
-        GFX.DrawString(Text, Me.Font, Brsh, RectangleF.FromLTRB(L + FIRSTENEMYIDNUM, T + 10, R - FIRSTENEMYIDNUM, B - 10))
+        GFX.DrawString(Text, Me.Font, Brsh, RectangleF.FromLTRB(L + 15, T + 10, R - 15, B - 10))
     End Sub
     Private Sub ResetGradientBrushes()
         'Joined FillBorder with FillWindow by combining parameters.
@@ -697,13 +697,13 @@ Partial Public Class Isla
         If MyMode = Dispmode.BattleScreen OrElse MyMode = Dispmode.WinBattle OrElse MyMode = Dispmode.LoseBattle Then
             ' Splash text appears only in the battle modes, 16 px below the fighter, and lasts 120
             ' counts.
-            SetNextSplashText(e.Change.ToString, RUNPROMPTSPEED, Battlers.Xof(e.Index), Battlers.Yof(e.Index) + 16)
+            SetNextSplashText(e.Change.ToString, 30, Battlers.Xof(e.Index), Battlers.Yof(e.Index) + 16)
         End If
     End Sub
 
     Private Sub Battlers_DodgedAttack(ByVal sender As Object, ByVal e As Island.IndexedEventArgs) _
      Handles Battlers.DodgedAttack
-        SetNextSplashText("Miss", RUNPROMPTSPEED, Battlers.Xof(e.Index), Battlers.Yof(e.Index) + 16)
+        SetNextSplashText("Miss", 30, Battlers.Xof(e.Index), Battlers.Yof(e.Index) + 16)
     End Sub
 
     Private Sub Battlers_LevelUp(ByVal sender As Object, ByVal e As Island.IndexedEventArgs) _

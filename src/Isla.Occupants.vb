@@ -20,49 +20,43 @@ Namespace Island
         ' the Add calls changes their list positions.
         Select Case MapID
             Case 141 'Hummingbird Nest
-                ' Constants such as NUMEVENTS, CRITICALLENGTH, ATKANIMLENGTH, FIRSTENEMYIDNUM,
-                ' TILESX, TILESY and RUNPROMPTSPEED are used throughout this method only for their
-                ' numeric value, in position and code slots alike. Changing one of them silently
-                ' moves or retypes every occupant that uses it.
-                Occupants.Add(New TileBasisFormat.MapCursor(1, 19, NUMEVENTS, Self.Boundary, 18, 46))
+                Occupants.Add(New TileBasisFormat.MapCursor(1, 19, 256, Self.Boundary, 18, 46))
                 Occupants.Add(New TileBasisFormat.MapCursor(5, 10, 32, Self.Boundary, 31, 11))
             Case 140 'Wasp Nest
-                Occupants.Add(New TileBasisFormat.MapCursor(5, 11, 32, Self.Boundary, RUNPROMPTSPEED, 10))
-                Occupants.Add(New TileBasisFormat.MapCursor(5, 6, NUMEVENTS, Self.Boundary, 17, 41))
-                Occupants.Add(New TileBasisFormat.MapCursor(21, 4, NUMEVENTS, Self.Boundary, 16, 39))
+                Occupants.Add(New TileBasisFormat.MapCursor(5, 11, 32, Self.Boundary, 30, 10))
+                Occupants.Add(New TileBasisFormat.MapCursor(5, 6, 256, Self.Boundary, 17, 41))
+                Occupants.Add(New TileBasisFormat.MapCursor(21, 4, 256, Self.Boundary, 16, 39))
             Case 139 'Beetle Nest
-                Occupants.Add(New TileBasisFormat.MapCursor(9, 7, NUMEVENTS, Self.Boundary, 14, 42))
-                Occupants.Add(New TileBasisFormat.MapCursor(5, 4, NUMEVENTS, Self.Boundary, 17, 47))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 7, 256, Self.Boundary, 14, 42))
+                Occupants.Add(New TileBasisFormat.MapCursor(5, 4, 256, Self.Boundary, 17, 47))
             Case 138
                 Occupants.Add(New TileBasisFormat.MapCursor(9, 7, 32, Self.Boundary, 29, 98))
             Case 137 'Fox Den
-                Occupants.Add(New TileBasisFormat.MapCursor(2, 10, NUMEVENTS, Self.Boundary, 18, 46))
-                Occupants.Add(New TileBasisFormat.MapCursor(6, 10, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, 44))
+                Occupants.Add(New TileBasisFormat.MapCursor(2, 10, 256, Self.Boundary, 18, 46))
+                Occupants.Add(New TileBasisFormat.MapCursor(6, 10, 256, Self.Boundary, 15, 44))
                 Occupants.Add(New TileBasisFormat.MapCursor(9, 9, 36, Self.Boundary, 28, 97))
             Case 136
-                Occupants.Add(New TileBasisFormat.MapCursor(3, 3, NUMEVENTS, Self.Boundary, CRITICALLENGTH, 51))
+                Occupants.Add(New TileBasisFormat.MapCursor(3, 3, 256, Self.Boundary, 20, 51))
             Case 135
-                Occupants.Add(New TileBasisFormat.MapCursor(3, 3, NUMEVENTS, Self.Boundary, 19, 50))
+                Occupants.Add(New TileBasisFormat.MapCursor(3, 3, 256, Self.Boundary, 19, 50))
             Case 134
-                Occupants.Add(New TileBasisFormat.MapCursor(3, 3, NUMEVENTS, Self.Boundary, 18, 45))
+                Occupants.Add(New TileBasisFormat.MapCursor(3, 3, 256, Self.Boundary, 18, 45))
             Case 130
-                Occupants.Add(New TileBasisFormat.MapCursor(25, 10, NUMEVENTS, Self.Boundary, 16, 39))
+                Occupants.Add(New TileBasisFormat.MapCursor(25, 10, 256, Self.Boundary, 16, 39))
             Case 129
                 Occupants.Add(New TileBasisFormat.MapCursor(28, 1, 32, Self.Boundary, 23, 1))
                 ' Four-argument calls leave the two trailing values to the constructor.
                 Occupants.Add(New TileBasisFormat.MapCursor(2, 3, 76, Self.Boundary))
             Case 128
-                Occupants.Add(New TileBasisFormat.MapCursor(14, 9, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, 38))
-                Occupants.Add(New TileBasisFormat.MapCursor(26, 3, 32, Self.Boundary, TILESY, 85))
-                Occupants.Add(New TileBasisFormat.MapCursor(22, 1, NUMEVENTS, Self.Boundary, 9, 14))
+                Occupants.Add(New TileBasisFormat.MapCursor(14, 9, 256, Self.Boundary, 15, 38))
+                Occupants.Add(New TileBasisFormat.MapCursor(26, 3, 32, Self.Boundary, 27, 85))
+                Occupants.Add(New TileBasisFormat.MapCursor(22, 1, 256, Self.Boundary, 9, 14))
                 Occupants.Add(New TileBasisFormat.MapCursor(3, 5, 32, Self.Boundary, 22, 33))
-                ' FIRSTENEMYIDNUM fills a position slot here, so this occupant's column follows
-                ' that constant.
-                Occupants.Add(New TileBasisFormat.MapCursor(FIRSTENEMYIDNUM, 5, NUMEVENTS, Self.Boundary, 11, 26))
-                ' This occupant reuses the codes FIRSTENEMYIDNUM and 38 from the first occupant of
+                Occupants.Add(New TileBasisFormat.MapCursor(15, 5, 256, Self.Boundary, 11, 26))
+                ' This occupant reuses the codes 15 and 38 from the first occupant of
                 ' this map, at a different tile. Nothing in this method checks that two occupants
                 ' avoid sharing a tile, so positions must be kept distinct by hand.
-                Occupants.Add(New TileBasisFormat.MapCursor(6, 9, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, 38))
+                Occupants.Add(New TileBasisFormat.MapCursor(6, 9, 256, Self.Boundary, 15, 38))
             Case 127
                 Occupants.Add(New TileBasisFormat.MapCursor(2, 5, 65, Self.Boundary))
             Case 126
@@ -70,69 +64,69 @@ Namespace Island
                 Occupants.Add(New TileBasisFormat.MapCursor(18, 11, 76, Self.Boundary))
                 Occupants.Add(New TileBasisFormat.MapCursor(24, 9, 65, Self.Boundary))
             Case 124
-                Occupants.Add(New TileBasisFormat.MapCursor(31, 22, NUMEVENTS, Self.Boundary, 14, TILESX))
+                Occupants.Add(New TileBasisFormat.MapCursor(31, 22, 256, Self.Boundary, 14, 35))
             Case 123
-                Occupants.Add(New TileBasisFormat.MapCursor(21, 6, NUMEVENTS, Self.Boundary, 7, 16))
+                Occupants.Add(New TileBasisFormat.MapCursor(21, 6, 256, Self.Boundary, 7, 16))
             Case 121
                 Occupants.Add(New TileBasisFormat.MapCursor(19, 16, 32, Self.Boundary, 21, 65))
-                Occupants.Add(New TileBasisFormat.MapCursor(CRITICALLENGTH, 7, 32, Self.Boundary, CRITICALLENGTH, 11))
+                Occupants.Add(New TileBasisFormat.MapCursor(20, 7, 32, Self.Boundary, 20, 11))
             Case 120
-                Occupants.Add(New TileBasisFormat.MapCursor(FIRSTENEMYIDNUM, 10, NUMEVENTS, Self.Boundary, 1, TILESY))
+                Occupants.Add(New TileBasisFormat.MapCursor(15, 10, 256, Self.Boundary, 1, 27))
             Case 119
                 Occupants.Add(New TileBasisFormat.MapCursor(29, 13, 32, Self.Boundary, 19, 2))
-                Occupants.Add(New TileBasisFormat.MapCursor(28, 19, NUMEVENTS, Self.Boundary, 8, 28))
+                Occupants.Add(New TileBasisFormat.MapCursor(28, 19, 256, Self.Boundary, 8, 28))
             Case 117
                 Occupants.Add(New TileBasisFormat.MapCursor(17, 7, 67, Self.Boundary))
             Case 114
-                Occupants.Add(New TileBasisFormat.MapCursor(CRITICALLENGTH, ATKANIMLENGTH, 32, Self.Boundary, 18, 1))
-                Occupants.Add(New TileBasisFormat.MapCursor(FIRSTENEMYIDNUM, 7, NUMEVENTS, Self.Boundary, 16, 39))
+                Occupants.Add(New TileBasisFormat.MapCursor(20, 12, 32, Self.Boundary, 18, 1))
+                Occupants.Add(New TileBasisFormat.MapCursor(15, 7, 256, Self.Boundary, 16, 39))
             Case 112
-                Occupants.Add(New TileBasisFormat.MapCursor(TILESY, 8, 32, Self.Boundary, 17, 11))
+                Occupants.Add(New TileBasisFormat.MapCursor(27, 8, 32, Self.Boundary, 17, 11))
                 ' Exactly one of the two branches runs, so the map holds the same number of
                 ' occupants by day and by night. Only the last two arguments differ; the position
                 ' stays 16, 13.
                 If IsNight Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(16, 13, NUMEVENTS, Self.Boundary, CRITICALLENGTH, 51))
+                    Occupants.Add(New TileBasisFormat.MapCursor(16, 13, 256, Self.Boundary, 20, 51))
                 Else
-                    Occupants.Add(New TileBasisFormat.MapCursor(16, 13, NUMEVENTS, Self.Boundary, 13, 33))
+                    Occupants.Add(New TileBasisFormat.MapCursor(16, 13, 256, Self.Boundary, 13, 33))
                 End If
             Case 111
-                Occupants.Add(New TileBasisFormat.MapCursor(9, 19, NUMEVENTS, Self.Boundary, 9, 26))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 19, 256, Self.Boundary, 9, 26))
             Case 110
-                Occupants.Add(New TileBasisFormat.MapCursor(7, 7, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, 40))
-                Occupants.Add(New TileBasisFormat.MapCursor(16, 18, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, 38))
+                Occupants.Add(New TileBasisFormat.MapCursor(7, 7, 256, Self.Boundary, 15, 40))
+                Occupants.Add(New TileBasisFormat.MapCursor(16, 18, 256, Self.Boundary, 15, 38))
                 Occupants.Add(New TileBasisFormat.MapCursor(25, 13, 32, Self.Boundary, 16, 10))
             Case 109
-                Occupants.Add(New TileBasisFormat.MapCursor(14, 9, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, LASTENEMYIDNUM))
-                Occupants.Add(New TileBasisFormat.MapCursor(22, 8, 32, Self.Boundary, FIRSTENEMYIDNUM, 10))
-                Occupants.Add(New TileBasisFormat.MapCursor(23, 14, NUMEVENTS, Self.Boundary, FIRSTENEMYIDNUM, 38))
+                Occupants.Add(New TileBasisFormat.MapCursor(14, 9, 256, Self.Boundary, 15, 37))
+                Occupants.Add(New TileBasisFormat.MapCursor(22, 8, 32, Self.Boundary, 15, 10))
+                Occupants.Add(New TileBasisFormat.MapCursor(23, 14, 256, Self.Boundary, 15, 38))
             Case 108
-                Occupants.Add(New TileBasisFormat.MapCursor(RUNPROMPTSPEED, 8, NUMEVENTS, Self.Boundary, 14, 36))
-                Occupants.Add(New TileBasisFormat.MapCursor(13, FIRSTENEMYIDNUM, 32, Self.Boundary, 14, 10))
+                Occupants.Add(New TileBasisFormat.MapCursor(30, 8, 256, Self.Boundary, 14, 36))
+                Occupants.Add(New TileBasisFormat.MapCursor(13, 15, 32, Self.Boundary, 14, 10))
             Case 107
                 Occupants.Add(New TileBasisFormat.MapCursor(18, 8, 67, Self.Boundary))
-                ' The 67 occupant added above and the TILESY, 5 occupant added after are placed by
+                ' The 67 occupant added above and the 27, 5 occupant added after are placed by
                 ' day and by night. Only the middle occupant depends on IsNight.
                 If IsNight Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(23, 16, NUMEVENTS, Self.Boundary, CRITICALLENGTH, 52))
+                    Occupants.Add(New TileBasisFormat.MapCursor(23, 16, 256, Self.Boundary, 20, 52))
                 Else
-                    Occupants.Add(New TileBasisFormat.MapCursor(23, 16, NUMEVENTS, Self.Boundary, 13, 34))
+                    Occupants.Add(New TileBasisFormat.MapCursor(23, 16, 256, Self.Boundary, 13, 34))
                 End If
-                Occupants.Add(New TileBasisFormat.MapCursor(TILESY, 5, 32, Self.Boundary, 13, 1))
+                Occupants.Add(New TileBasisFormat.MapCursor(27, 5, 32, Self.Boundary, 13, 1))
             Case 106
-                Occupants.Add(New TileBasisFormat.MapCursor(14, 11, NUMEVENTS, Self.Boundary, 14, TILESX))
-                Occupants.Add(New TileBasisFormat.MapCursor(18, 17, NUMEVENTS, Self.Boundary, ATKANIMLENGTH, 31))
+                Occupants.Add(New TileBasisFormat.MapCursor(14, 11, 256, Self.Boundary, 14, 35))
+                Occupants.Add(New TileBasisFormat.MapCursor(18, 17, 256, Self.Boundary, 12, 31))
             Case 105
                 Occupants.Add(New TileBasisFormat.MapCursor(5, 13, 67, Self.Boundary))
-                Occupants.Add(New TileBasisFormat.MapCursor(8, CRITICALLENGTH, 32, Self.Boundary, 24, 64))
-                Occupants.Add(New TileBasisFormat.MapCursor(9, CRITICALLENGTH, 32, Self.Boundary, 25, 41))
-                Occupants.Add(New TileBasisFormat.MapCursor(10, CRITICALLENGTH, 32, Self.Boundary, 26, 64))
+                Occupants.Add(New TileBasisFormat.MapCursor(8, 20, 32, Self.Boundary, 24, 64))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 20, 32, Self.Boundary, 25, 41))
+                Occupants.Add(New TileBasisFormat.MapCursor(10, 20, 32, Self.Boundary, 26, 64))
             Case 103
                 ' The same tile, 17, 13, is used for both branches.
                 If IsNight Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(17, 13, NUMEVENTS, Self.Boundary, CRITICALLENGTH, 52))
+                    Occupants.Add(New TileBasisFormat.MapCursor(17, 13, 256, Self.Boundary, 20, 52))
                 Else
-                    Occupants.Add(New TileBasisFormat.MapCursor(17, 13, NUMEVENTS, Self.Boundary, 13, 34))
+                    Occupants.Add(New TileBasisFormat.MapCursor(17, 13, 256, Self.Boundary, 13, 34))
                 End If
             Case 74
                 Occupants.Add(New TileBasisFormat.MapCursor(7, 3, 71, Self.Boundary))
@@ -161,49 +155,49 @@ Namespace Island
             Case 91
                 ' The same tile, 23, 22, is used for both branches.
                 If IsNight Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(23, 22, NUMEVENTS, Self.Boundary, 6, RUNPROMPTSPEED))
+                    Occupants.Add(New TileBasisFormat.MapCursor(23, 22, 256, Self.Boundary, 6, 30))
                 Else
-                    Occupants.Add(New TileBasisFormat.MapCursor(23, 22, NUMEVENTS, Self.Boundary, 10, 22))
+                    Occupants.Add(New TileBasisFormat.MapCursor(23, 22, 256, Self.Boundary, 10, 22))
                 End If
             Case 93
-                Occupants.Add(New TileBasisFormat.MapCursor(1, 2, NUMEVENTS, Self.Boundary, 7, 16))
-                Occupants.Add(New TileBasisFormat.MapCursor(7, 10, NUMEVENTS, Self.Boundary, 11, 26))
+                Occupants.Add(New TileBasisFormat.MapCursor(1, 2, 256, Self.Boundary, 7, 16))
+                Occupants.Add(New TileBasisFormat.MapCursor(7, 10, 256, Self.Boundary, 11, 26))
                 ' This repeats the codes 7 and 16 used two lines up, at another tile.
-                Occupants.Add(New TileBasisFormat.MapCursor(10, 21, NUMEVENTS, Self.Boundary, 7, 16))
-                Occupants.Add(New TileBasisFormat.MapCursor(2, 18, NUMEVENTS, Self.Boundary, 0, 29))
-                Occupants.Add(New TileBasisFormat.MapCursor(9, 5, NUMEVENTS, Self.Boundary, 7, 19))
+                Occupants.Add(New TileBasisFormat.MapCursor(10, 21, 256, Self.Boundary, 7, 16))
+                Occupants.Add(New TileBasisFormat.MapCursor(2, 18, 256, Self.Boundary, 0, 29))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 5, 256, Self.Boundary, 7, 19))
             Case 94
                 ' 0 + 6 and 0 + 2 resolve to 6 and 2. The same two offsets recur on maps 95 and
                 ' 96.
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 6, 8, NUMEVENTS, Self.Boundary, 8, 23))
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 2, 8, NUMEVENTS, Self.Boundary, ATKANIMLENGTH, TILESY))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 6, 8, 256, Self.Boundary, 8, 23))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 2, 8, 256, Self.Boundary, 12, 27))
 
             Case 95
                 Occupants.Add(New TileBasisFormat.MapCursor(11, 1, 32, Self.Boundary, 11, 1))
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 6, 23, NUMEVENTS, Self.Boundary, 9, 26))
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 2, ATKANIMLENGTH, NUMEVENTS, Self.Boundary, ATKANIMLENGTH, 28))
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 7, 4, NUMEVENTS, Self.Boundary, 11, 29))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 6, 23, 256, Self.Boundary, 9, 26))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 2, 12, 256, Self.Boundary, 12, 28))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 7, 4, 256, Self.Boundary, 11, 29))
             Case 96
                 ' This occupant exists only while Progress is exactly 3. Because it is added
                 ' before the other two, their list positions shift by one when it is present.
                 If Progress = 3 Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(5, 1, 34, Self.Boundary, ATKANIMLENGTH, 135)) 'Light Trap
+                    Occupants.Add(New TileBasisFormat.MapCursor(5, 1, 34, Self.Boundary, 12, 135)) 'Light Trap
                 End If
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 6, 4, NUMEVENTS, Self.Boundary, 6, RUNPROMPTSPEED))
-                Occupants.Add(New TileBasisFormat.MapCursor(0 + 2, 4, NUMEVENTS, Self.Boundary, ATKANIMLENGTH, 31))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 6, 4, 256, Self.Boundary, 6, 30))
+                Occupants.Add(New TileBasisFormat.MapCursor(0 + 2, 4, 256, Self.Boundary, 12, 31))
             Case 1
                 Occupants.Add(New TileBasisFormat.MapCursor(5, 11, 64, Self.Boundary))
             Case 2
                 Occupants.Add(New TileBasisFormat.MapCursor(1, 1, 32, Self.Boundary, 0, 1))
             Case 4
-                Occupants.Add(New TileBasisFormat.MapCursor(1, 1, NUMEVENTS, Self.Boundary, 0, 1))
+                Occupants.Add(New TileBasisFormat.MapCursor(1, 1, 256, Self.Boundary, 0, 1))
 
             Case 6
                 'Tutorial Laser Puzzle
-                Occupants.Add(New TileBasisFormat.MapCursor(28, 18, NUMEVENTS, Self.Boundary, 1, 2))
-                Occupants.Add(New TileBasisFormat.MapCursor(ATKANIMLENGTH, 17, NUMEVENTS, Self.Boundary, 0, 0)) 'Mirror
+                Occupants.Add(New TileBasisFormat.MapCursor(28, 18, 256, Self.Boundary, 1, 2))
+                Occupants.Add(New TileBasisFormat.MapCursor(12, 17, 256, Self.Boundary, 0, 0)) 'Mirror
             Case 8
-                Occupants.Add(New TileBasisFormat.MapCursor(3, 11, NUMEVENTS, Self.Boundary, 2, 3))
+                Occupants.Add(New TileBasisFormat.MapCursor(3, 11, 256, Self.Boundary, 2, 3))
             Case 15
                 ' Some calls with codes 65, 66 and 67 pass 0, 0 explicitly, while others with the
                 ' same codes use the four-argument form.
@@ -212,96 +206,96 @@ Namespace Island
                 Occupants.Add(New TileBasisFormat.MapCursor(13, 14, 65, Self.Boundary, 0, 0))
             Case 18
                 Occupants.Add(New TileBasisFormat.MapCursor(11, 16, 66, Self.Boundary, 0, 0))
-                Occupants.Add(New TileBasisFormat.MapCursor(9, ATKANIMLENGTH, 67, Self.Boundary, 0, 0))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 12, 67, Self.Boundary, 0, 0))
             Case 19
                 'Bertuss 
-                Occupants.Add(New TileBasisFormat.MapCursor(8, 17, NUMEVENTS, Self.Boundary, 1, 8))
+                Occupants.Add(New TileBasisFormat.MapCursor(8, 17, 256, Self.Boundary, 1, 8))
             Case 20
                 'Jay 
-                Occupants.Add(New TileBasisFormat.MapCursor(8, 17, NUMEVENTS, Self.Boundary, 2, 3))
+                Occupants.Add(New TileBasisFormat.MapCursor(8, 17, 256, Self.Boundary, 2, 3))
             Case 23
                 'Rikway 
-                Occupants.Add(New TileBasisFormat.MapCursor(11, 3, NUMEVENTS, Self.Boundary, 1, 2))
+                Occupants.Add(New TileBasisFormat.MapCursor(11, 3, 256, Self.Boundary, 1, 2))
             Case 27
                 'Bilbo
-                Occupants.Add(New TileBasisFormat.MapCursor(ATKANIMLENGTH, 10, NUMEVENTS, Self.Boundary, 1, 8))
+                Occupants.Add(New TileBasisFormat.MapCursor(12, 10, 256, Self.Boundary, 1, 8))
                 'Hector 
-                Occupants.Add(New TileBasisFormat.MapCursor(17, 14, NUMEVENTS, Self.Boundary, 2, 4))
+                Occupants.Add(New TileBasisFormat.MapCursor(17, 14, 256, Self.Boundary, 2, 4))
             Case 28
                 'Ting Ting 
-                Occupants.Add(New TileBasisFormat.MapCursor(17, FIRSTENEMYIDNUM, NUMEVENTS, Self.Boundary, 0, 5))
+                Occupants.Add(New TileBasisFormat.MapCursor(17, 15, 256, Self.Boundary, 0, 5))
             Case 29
                 'Ally 
-                Occupants.Add(New TileBasisFormat.MapCursor(22, 6, NUMEVENTS, Self.Boundary, 0, 6))
+                Occupants.Add(New TileBasisFormat.MapCursor(22, 6, 256, Self.Boundary, 0, 6))
             Case 30
                 'Opal
-                Occupants.Add(New TileBasisFormat.MapCursor(13, 17, NUMEVENTS, Self.Boundary, 0, 5))
+                Occupants.Add(New TileBasisFormat.MapCursor(13, 17, 256, Self.Boundary, 0, 5))
                 'Byrd 
-                Occupants.Add(New TileBasisFormat.MapCursor(16, 23, NUMEVENTS, Self.Boundary, 2, 3))
+                Occupants.Add(New TileBasisFormat.MapCursor(16, 23, 256, Self.Boundary, 2, 3))
                 'Dew 
-                Occupants.Add(New TileBasisFormat.MapCursor(17, 11, NUMEVENTS, Self.Boundary, 0, 2))
+                Occupants.Add(New TileBasisFormat.MapCursor(17, 11, 256, Self.Boundary, 0, 2))
             Case 33
                 'Thumper 
-                Occupants.Add(New TileBasisFormat.MapCursor(7, ATKANIMLENGTH, NUMEVENTS, Self.Boundary, 1, 2))
+                Occupants.Add(New TileBasisFormat.MapCursor(7, 12, 256, Self.Boundary, 1, 2))
             Case 37
                 'Mai 
-                Occupants.Add(New TileBasisFormat.MapCursor(22, 11, NUMEVENTS, Self.Boundary, 1, 7))
+                Occupants.Add(New TileBasisFormat.MapCursor(22, 11, 256, Self.Boundary, 1, 7))
             Case 39
                 'Paradise Cruise Physics
-                Occupants.Add(New TileBasisFormat.MapCursor(9, FIRSTENEMYIDNUM, NUMEVENTS, Self.Boundary, 2, 9))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 15, 256, Self.Boundary, 2, 9))
             Case 40
                 'Paradise Cruise Cannon
-                Occupants.Add(New TileBasisFormat.MapCursor(9, FIRSTENEMYIDNUM, NUMEVENTS, Self.Boundary, 0, 6))
+                Occupants.Add(New TileBasisFormat.MapCursor(9, 15, 256, Self.Boundary, 0, 6))
             Case 42
-                Occupants.Add(New TileBasisFormat.MapCursor(RUNPROMPTSPEED, 11, NUMEVENTS, Self.Boundary, 3, 10))
+                Occupants.Add(New TileBasisFormat.MapCursor(30, 11, 256, Self.Boundary, 3, 10))
             Case 44
                 'Bunny 
-                Occupants.Add(New TileBasisFormat.MapCursor(7, 11, NUMEVENTS, Self.Boundary, 3, 10))
-                Occupants.Add(New TileBasisFormat.MapCursor(29, FIRSTENEMYIDNUM, NUMEVENTS, Self.Boundary, 2, 9))
+                Occupants.Add(New TileBasisFormat.MapCursor(7, 11, 256, Self.Boundary, 3, 10))
+                Occupants.Add(New TileBasisFormat.MapCursor(29, 15, 256, Self.Boundary, 2, 9))
             Case 45
                 'Fergy 
-                Occupants.Add(New TileBasisFormat.MapCursor(13, 6 + 1, NUMEVENTS, Self.Boundary, 3, ATKANIMLENGTH))
-                Occupants.Add(New TileBasisFormat.MapCursor(21, ATKANIMLENGTH, NUMEVENTS, Self.Boundary, 1, 7))
+                Occupants.Add(New TileBasisFormat.MapCursor(13, 6 + 1, 256, Self.Boundary, 3, 12))
+                Occupants.Add(New TileBasisFormat.MapCursor(21, 12, 256, Self.Boundary, 1, 7))
                 'Chutney 
-                Occupants.Add(New TileBasisFormat.MapCursor(13 + 5, CRITICALLENGTH, NUMEVENTS, Self.Boundary, 3, 11))
+                Occupants.Add(New TileBasisFormat.MapCursor(13 + 5, 20, 256, Self.Boundary, 3, 11))
             Case 46
                 'Cardinal 
-                Occupants.Add(New TileBasisFormat.MapCursor(18, ATKANIMLENGTH, NUMEVENTS, Self.Boundary, 3, ATKANIMLENGTH))
+                Occupants.Add(New TileBasisFormat.MapCursor(18, 12, 256, Self.Boundary, 3, 12))
             Case 47
                 'Rabbitlight 
-                Occupants.Add(New TileBasisFormat.MapCursor(20 + 3, 8, NUMEVENTS, Self.Boundary, 2, 9))
+                Occupants.Add(New TileBasisFormat.MapCursor(20 + 3, 8, 256, Self.Boundary, 2, 9))
             Case 48
                 ' 20 - 1 and 3 + 1 resolve to 19 and 4.
-                Occupants.Add(New TileBasisFormat.MapCursor(20 - 1, 3 + 1, NUMEVENTS, Self.Boundary, 3, 11))
+                Occupants.Add(New TileBasisFormat.MapCursor(20 - 1, 3 + 1, 256, Self.Boundary, 3, 11))
                 'New Bilbo 
-                Occupants.Add(New TileBasisFormat.MapCursor(TILESY, 8, NUMEVENTS, Self.Boundary, 0, 5))
+                Occupants.Add(New TileBasisFormat.MapCursor(27, 8, 256, Self.Boundary, 0, 5))
             Case 49
                 'Ashu 
-                Occupants.Add(New TileBasisFormat.MapCursor(5, 0 + 1, NUMEVENTS, Self.Boundary, 0, 2))
+                Occupants.Add(New TileBasisFormat.MapCursor(5, 0 + 1, 256, Self.Boundary, 0, 2))
             Case 53
                 'Jansley
-                Occupants.Add(New TileBasisFormat.MapCursor(6 + 1, 9 + 1, TILESX, Self.Boundary, 1, 96))
+                Occupants.Add(New TileBasisFormat.MapCursor(6 + 1, 9 + 1, 35, Self.Boundary, 1, 96))
             Case 55
                 'Fire Dragon II 
-                Occupants.Add(New TileBasisFormat.MapCursor(FIRSTENEMYIDNUM, 3, NUMEVENTS, Self.Boundary, 2, 18))
+                Occupants.Add(New TileBasisFormat.MapCursor(15, 3, 256, Self.Boundary, 2, 18))
             Case 56
                 'Domovik 
                 Occupants.Add(New TileBasisFormat.MapCursor(9, 0 + 1, 36, Self.Boundary, 2, 1))
             Case 57
                 'Chuck
-                Occupants.Add(New TileBasisFormat.MapCursor(11, 8 + 1, NUMEVENTS, Self.Boundary, 0, 19))
+                Occupants.Add(New TileBasisFormat.MapCursor(11, 8 + 1, 256, Self.Boundary, 0, 19))
             Case 58
                 'Domovik 
                 Occupants.Add(New TileBasisFormat.MapCursor(11, 9 + 1, 36, Self.Boundary, 3, 128))
                 'Bunny in ice 
-                Occupants.Add(New TileBasisFormat.MapCursor(7 + 1, 3, NUMEVENTS, Self.Boundary, 2, 9))
+                Occupants.Add(New TileBasisFormat.MapCursor(7 + 1, 3, 256, Self.Boundary, 2, 9))
             Case 59
-                Occupants.Add(New TileBasisFormat.MapCursor(2, 0 + 1, TILESX, Self.Boundary, 4, 64))
+                Occupants.Add(New TileBasisFormat.MapCursor(2, 0 + 1, 35, Self.Boundary, 4, 64))
             Case 60
                 Occupants.Add(New TileBasisFormat.MapCursor(0 + 1, 0 + 1, 36, Self.Boundary, 5, 2))
             Case 62
                 'Piggy 
-                Occupants.Add(New TileBasisFormat.MapCursor(CRITICALLENGTH, ATKANIMLENGTH, NUMEVENTS, Self.Boundary, 9, 14))
+                Occupants.Add(New TileBasisFormat.MapCursor(20, 12, 256, Self.Boundary, 9, 14))
                 ' The box appears only while Progress is 3 and the inventory check for one
                 ' Metal_Box fails. So a held box and a placed box are not both present.
                 If Progress = 3 Then
@@ -311,30 +305,30 @@ Namespace Island
                 End If
             Case 63
                 'Ol Master with Hat (and sword). 
-                Occupants.Add(New TileBasisFormat.MapCursor(25, 13, NUMEVENTS, Self.Boundary, 3, CRITICALLENGTH))
+                Occupants.Add(New TileBasisFormat.MapCursor(25, 13, 256, Self.Boundary, 3, 20))
             Case 64
                 'Stoneheart 
                 Occupants.Add(New TileBasisFormat.MapCursor(28, 14 - 1, 32, Self.Boundary, 6, 10))
             Case 65
-                ' Both branches keep the tile fixed at ATKANIMLENGTH, 21 and change only the
+                ' Both branches keep the tile fixed at 12, 21 and change only the
                 ' trailing codes.
                 If IsNight Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(ATKANIMLENGTH, 21, NUMEVENTS, Self.Boundary, 6, FIRSTENEMYIDNUM))
+                    Occupants.Add(New TileBasisFormat.MapCursor(12, 21, 256, Self.Boundary, 6, 15))
                 Else
-                    Occupants.Add(New TileBasisFormat.MapCursor(ATKANIMLENGTH, 21, NUMEVENTS, Self.Boundary, 10, 25))
+                    Occupants.Add(New TileBasisFormat.MapCursor(12, 21, 256, Self.Boundary, 10, 25))
                 End If
             Case 66
-                Occupants.Add(New TileBasisFormat.MapCursor(CRITICALLENGTH, 8, NUMEVENTS, Self.Boundary, 8, 23))
-                Occupants.Add(New TileBasisFormat.MapCursor(31, 8, NUMEVENTS, Self.Boundary, 8, 24))
+                Occupants.Add(New TileBasisFormat.MapCursor(20, 8, 256, Self.Boundary, 8, 23))
+                Occupants.Add(New TileBasisFormat.MapCursor(31, 8, 256, Self.Boundary, 8, 24))
             Case 67
                 'Toad 
-                Occupants.Add(New TileBasisFormat.MapCursor(16, 10, NUMEVENTS, Self.Boundary, 9, 14))
-                Occupants.Add(New TileBasisFormat.MapCursor(FIRSTENEMYIDNUM, 16, 32, Self.Boundary, 7, 129))
+                Occupants.Add(New TileBasisFormat.MapCursor(16, 10, 256, Self.Boundary, 9, 14))
+                Occupants.Add(New TileBasisFormat.MapCursor(15, 16, 32, Self.Boundary, 7, 129))
                 'Bilbo 
                 If IsNight Then
-                    Occupants.Add(New TileBasisFormat.MapCursor(25, 6, NUMEVENTS, Self.Boundary, 6, 21))
+                    Occupants.Add(New TileBasisFormat.MapCursor(25, 6, 256, Self.Boundary, 6, 21))
                 Else
-                    Occupants.Add(New TileBasisFormat.MapCursor(25, 6, NUMEVENTS, Self.Boundary, 10, 17))
+                    Occupants.Add(New TileBasisFormat.MapCursor(25, 6, 256, Self.Boundary, 10, 17))
                 End If
         End Select
     End Sub

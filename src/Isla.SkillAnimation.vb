@@ -44,7 +44,7 @@ Partial Public Class Isla
                     ' source at (300, 150) give m = 0.5 and b = 0. Each frame then finds its y
                     ' from its x on that line.
                     SlopeIntercept(1) = Battlers.Yof(CurTarget) - SlopeIntercept(0) * Battlers(CurTarget)
-                Case FIRSTENEMYIDNUM
+                Case 15
                     Boombox.PlayQuickWave(Application.StartupPath & "\Hardline Missile.wav")
                     'Slopeintercept(0) is the slope; slopeintercept(1) is the y-intercept
                     Relx = Convert.ToSingle(Battlers(CurSource))
@@ -53,10 +53,10 @@ Partial Public Class Isla
                     ' drawn at the source's x.
                     GFX.DrawImage(AttackPicture, Relx, Rely, New RectangleF(11 << 4, 0, 16, 16), GraphicsUnit.Pixel)
                 Case 4 To 14 'animation cycle
-                    ' With k = FIRSTENEMYIDNUM - AnimCycle, x is at the source when k = 0 and on
+                    ' With k = 15 - AnimCycle, x is at the source when k = 0 and on
                     ' the target when k = 12 (144 = 12 squared). The squared term makes the shell
                     ' speed up toward the target.
-                    Relx = Convert.ToSingle(Battlers(CurTarget) - (1 - (FIRSTENEMYIDNUM - AnimCycle) * (FIRSTENEMYIDNUM - AnimCycle) / 144) * (Battlers(CurTarget) - Battlers(CurSource)))
+                    Relx = Convert.ToSingle(Battlers(CurTarget) - (1 - (15 - AnimCycle) * (15 - AnimCycle) / 144) * (Battlers(CurTarget) - Battlers(CurSource)))
                     Rely = Convert.ToSingle(SlopeIntercept(0) * Relx + SlopeIntercept(1))
                     ' Flight cells run from x = 160 at count 14 down to 0 at count 4. Counts 1 to
                     ' 3 draw nothing before the attack.
@@ -78,12 +78,12 @@ Partial Public Class Isla
                     ' opposite points of these three. The radius is 2 * AnimCycle, so the ring
                     ' shrinks from 138 px to 2 px onto the target while spinning 1/3 radian per
                     ' tick.
-                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 + 2 * AnimCycle * Math.Cos(AnimCycle / 3)), CenterY - 6 + Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3)), ATKANIMLENGTH, ATKANIMLENGTH))
-                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 + 2 * AnimCycle * Math.Cos(AnimCycle / 3 + Math.PI / 3)), CenterY - 6 + Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + Math.PI / 3)), ATKANIMLENGTH, ATKANIMLENGTH))
-                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 + 2 * AnimCycle * Math.Cos(AnimCycle / 3 + 2 * Math.PI / 3)), CenterY - 6 + Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + 2 * Math.PI / 3)), ATKANIMLENGTH, ATKANIMLENGTH))
-                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 - 2 * AnimCycle * Math.Cos(AnimCycle / 3)), CenterY - 6 - Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3)), ATKANIMLENGTH, ATKANIMLENGTH))
-                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 - 2 * AnimCycle * Math.Cos(AnimCycle / 3 + Math.PI / 3)), CenterY - 6 - Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + Math.PI / 3)), ATKANIMLENGTH, ATKANIMLENGTH))
-                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 - 2 * AnimCycle * Math.Cos(AnimCycle / 3 + 2 * Math.PI / 3)), CenterY - 6 - Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + 2 * Math.PI / 3)), ATKANIMLENGTH, ATKANIMLENGTH))
+                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 + 2 * AnimCycle * Math.Cos(AnimCycle / 3)), CenterY - 6 + Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3)), 12, 12))
+                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 + 2 * AnimCycle * Math.Cos(AnimCycle / 3 + Math.PI / 3)), CenterY - 6 + Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + Math.PI / 3)), 12, 12))
+                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 + 2 * AnimCycle * Math.Cos(AnimCycle / 3 + 2 * Math.PI / 3)), CenterY - 6 + Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + 2 * Math.PI / 3)), 12, 12))
+                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 - 2 * AnimCycle * Math.Cos(AnimCycle / 3)), CenterY - 6 - Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3)), 12, 12))
+                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 - 2 * AnimCycle * Math.Cos(AnimCycle / 3 + Math.PI / 3)), CenterY - 6 - Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + Math.PI / 3)), 12, 12))
+                    GFX.FillEllipse(Brushes.Snow, New Rectangle(Convert.ToInt32(CenterX - 6 - 2 * AnimCycle * Math.Cos(AnimCycle / 3 + 2 * Math.PI / 3)), CenterY - 6 - Convert.ToInt32(2 * AnimCycle * Math.Sin(AnimCycle / 3 + 2 * Math.PI / 3)), 12, 12))
                     If AnimCycle = 3 Then Boombox.PlayQuickWave(Application.StartupPath & "\Grappling Hook.wav")
                 Case 0
                     ResetNonBase()
@@ -103,9 +103,9 @@ Partial Public Class Isla
                     CenterY = MidpointY(CurTarget)
                     ' Integer division keeps the Point coordinates whole. At count 11 the apex
                     ' reaches y = 0, where the moon sits for counts 10 down to 1.
-                    GFX.FillPolygon(Darkener, New Point() {New Point(CenterX, (AnimCycle - 11) * CenterY \ TILESX), New Point(CenterX - (AnimCycle - 10) * (CenterY >> 2) \ TILESX, CenterY + ATKANIMLENGTH), New Point(CenterX + (AnimCycle - 10) * (CenterY >> 2) \ TILESX, CenterY + ATKANIMLENGTH)})
+                    GFX.FillPolygon(Darkener, New Point() {New Point(CenterX, (AnimCycle - 11) * CenterY \ 35), New Point(CenterX - (AnimCycle - 10) * (CenterY >> 2) \ 35, CenterY + 12), New Point(CenterX + (AnimCycle - 10) * (CenterY >> 2) \ 35, CenterY + 12)})
                     ' Each 38 px moon cell is held for two ticks ((AnimCycle Mod 18) >> 1).
-                    GFX.DrawImage(AttackPicture, CenterX - 19, (AnimCycle - 11) * (CenterY - 16) \ TILESX, New Rectangle(38 * ((AnimCycle Mod 18) >> 1), 0, 38, 32), GraphicsUnit.Pixel)
+                    GFX.DrawImage(AttackPicture, CenterX - 19, (AnimCycle - 11) * (CenterY - 16) \ 35, New Rectangle(38 * ((AnimCycle Mod 18) >> 1), 0, 38, 32), GraphicsUnit.Pixel)
                 Case 10
                     ' The cell at x = 190 is cell 5, shown on the frame that plays the beam sound.
                     GFX.DrawImage(AttackPicture, MidpointX(CurTarget) - 19, 0, New Rectangle(190, 0, 38, 32), GraphicsUnit.Pixel)
@@ -135,7 +135,7 @@ Partial Public Class Isla
                         ' 64x64. Counts 20 to 23 draw nothing.
                         GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 32, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 32, 64, 64), 32 * (10 - AnimCycle Mod 10), 0, 32, 32, GraphicsUnit.Pixel)
                     Else
-                        GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) - 24, Battlers.Yof(CurTarget) - CRITICALLENGTH, 64, 64), 32 * (10 - AnimCycle Mod 10), 0, 32, 32, GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) - 24, Battlers.Yof(CurTarget) - 20, 64, 64), 32 * (10 - AnimCycle Mod 10), 0, 32, 32, GraphicsUnit.Pixel)
                     End If
 
                     If AnimCycle = 19 Then
@@ -156,9 +156,9 @@ Partial Public Class Isla
                     AttackPicture.MakeTransparent(Color.Green)
                 Case 0 To 19
                     If CurTarget > 4 Then
-                        GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 32, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 32, 64, 64), RUNPROMPTSPEED * (10 - AnimCycle Mod 10), 0, RUNPROMPTSPEED, RUNPROMPTSPEED, GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 32, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 32, 64, 64), 30 * (10 - AnimCycle Mod 10), 0, 30, 30, GraphicsUnit.Pixel)
                     Else
-                        GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) - 24, Battlers.Yof(CurTarget) - CRITICALLENGTH, 64, 64), RUNPROMPTSPEED * (10 - AnimCycle Mod 10), 0, RUNPROMPTSPEED, RUNPROMPTSPEED, GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, New Rectangle(Battlers(CurTarget) - 24, Battlers.Yof(CurTarget) - 20, 64, 64), 30 * (10 - AnimCycle Mod 10), 0, 30, 30, GraphicsUnit.Pixel)
                     End If
 
                     If AnimCycle = 19 Then
@@ -227,7 +227,7 @@ Partial Public Class Isla
                     SlopeIntercept(0) = (Battlers.Yof(CurSource) - Battlers.Yof(CurTarget)) / (Battlers(CurSource) - Battlers(CurTarget))
                     SlopeIntercept(1) = Battlers.Yof(CurTarget) - SlopeIntercept(0) * Battlers(CurTarget)
                     AnimCycle = 16         '16 cycles: 0-fifteen for animation. 
-                Case 0 To FIRSTENEMYIDNUM
+                Case 0 To 15
                     ' The point moves along the source-target line from 1.5 of the way at count 15
                     ' back to the midpoint at count 0. For example, with the source at x = 300 and
                     ' the target at x = 100, it goes from 0 to 200.
@@ -236,7 +236,7 @@ Partial Public Class Isla
                     ' The -30 and -7 center the 61x15 cell on the line. The sprite cycles through
                     ' 4 cells.
                     GFX.DrawImage(AttackPicture, Relm - 30, Relz - 7, New RectangleF((AnimCycle Mod 4) * 61, 0, 61, 15), GraphicsUnit.Pixel)
-                    If AnimCycle = FIRSTENEMYIDNUM Then
+                    If AnimCycle = 15 Then
                         Boombox.PlayQuickWave(Application.StartupPath & "\Blaster.wav")
                     ElseIf AnimCycle = 0 Then
                         ResetNonBase()
@@ -360,9 +360,9 @@ Partial Public Class Isla
                     Boombox.PlayQuickWave(Application.StartupPath & "\UFO 2.wav")
                 Case 89 To 98
                     If CurTarget > 4 Then
-                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     Else
-                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     End If
                     ' The tint is drawn after the sprite every frame, so it covers the sprite too.
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
@@ -370,11 +370,11 @@ Partial Public Class Isla
                     If CurTarget > 4 Then
                         CenterX = Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17
                         CenterY = Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36
-                        GFX.DrawImage(AttackPicture, CenterX, CenterY, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, CenterX, CenterY, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     Else
                         CenterX = Battlers(CurTarget) - 9
                         CenterY = Battlers.Yof(CurTarget) - 6
-                        GFX.DrawImage(AttackPicture, CenterX, CenterY, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, CenterX, CenterY, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     End If
                     ' Three orbs 120 degrees apart circle with radius 20 across and 10 down,
                     ' making a full turn every 16 ticks. Their y goes from about 0.95 * CenterY at
@@ -385,9 +385,9 @@ Partial Public Class Isla
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                 Case 49 To 68
                     If CurTarget > 4 Then
-                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     Else
-                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     End If
 
                     If CurSource <= 4 Then
@@ -406,9 +406,9 @@ Partial Public Class Isla
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                 Case 44 To 48
                     If CurTarget > 4 Then
-                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Width >> 1) - 17, Battlers.Yof(CurTarget) + (Monstrects(Battlers.PickFighter(CurTarget).IDNumber - FIRSTENEMYIDNUM).Height >> 1) - 36, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     Else
-                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, RUNPROMPTSPEED), GraphicsUnit.Pixel)
+                        GFX.DrawImage(AttackPicture, Battlers(CurTarget) - 9, Battlers.Yof(CurTarget) - 6, New Rectangle(33 * (AnimCycle Mod 4), 0, 33, 30), GraphicsUnit.Pixel)
                     End If
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                 ' Jumps to 1 so the next call's decrement lands on 0 and finishes. Counts 1 to 42

@@ -57,7 +57,7 @@ Partial Public Class Isla
         'Isla
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
-        Me.ClientSize = New System.Drawing.Size(HRATIONRECOVER, 197)
+        Me.ClientSize = New System.Drawing.Size(200, 197)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.KeyPreview = True
         Me.MaximizeBox = False
