@@ -440,24 +440,24 @@ Namespace Island
     End Sub
     Public Sub AttackFighter(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofhits As Int32, ByVal Multiplier As Int32)
         Dim Immediate, DMG As Int32
-        Dim RenewedDV As Derivector, FarFromInt As Double
+        Dim RenewedDV As Derivector, Damage As Double
         ' This is burden from the attack against defence with armour. It lands on the target, and
         ' NewTurnUpdate turns its X into damage.
         RenewedDV = Derivector.BurdenDV(Me.Offense, Target.Defensev)
         Target.Burden.Add(RenewedDV)
         Target.Status = Target.Status And Not StatusEffects.Asleep
         Immediate = MakeHit(Numberofhits, Ri) * Multiplier
-        FarFromInt = ToDamage(Immediate, Target)
+        Damage = ToDamage(Immediate, Target)
         'checking for critical hit
-        FarFromInt = TryCriticalHit(Target, FarFromInt, Ri)
-        FarFromInt = StatusAlterOfDamage(FarFromInt, Target)
-        DMG = CInt(FarFromInt)
+        Damage = TryCriticalHit(Target, Damage, Ri)
+        Damage = StatusAlterOfDamage(Damage, Target)
+        DMG = CInt(Damage)
         Target.HP -= CInt(DMG)
     End Sub
     Public Sub AttackFighter(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofhits As Int32, ByVal Multiplier As Int32, _
                             ByVal StatusAilment As StatusEffects, ByVal PercentChance As Single)
         Dim Immediate, DMG As Int32
-        Dim RenewedDV As Derivector, FarFromInt As Double
+        Dim RenewedDV As Derivector, Damage As Double
         ' This overload uses Defense without ArmorDef for the burden.
         RenewedDV = Derivector.BurdenDV(Me.Offense, Target.Defense)
         Target.Burden.Add(RenewedDV)
@@ -476,27 +476,27 @@ Namespace Island
                 Target.Status = (Target.Status Or StatusEffects.Slowed)
             End If
         End If
-        FarFromInt = ToDamage(Immediate, Target)
+        Damage = ToDamage(Immediate, Target)
         'checking for critical hit
-        FarFromInt = TryCriticalHit(Target, FarFromInt, Ri)
-        FarFromInt = StatusAlterOfDamage(FarFromInt, Target)
-        DMG = CInt(FarFromInt)
+        Damage = TryCriticalHit(Target, Damage, Ri)
+        Damage = StatusAlterOfDamage(Damage, Target)
+        DMG = CInt(Damage)
         Target.HP -= CInt(DMG)
     End Sub
     Public Function AtkNonPhysical(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofstrikes As Int32, ByVal Multiplier As Int32) As Boolean
         Dim Immediate, DMG As Int32
-        Dim FarFromInt As Double
+        Dim Damage As Double
         Immediate = MakeStrike(Numberofstrikes, Ri) * Multiplier
-        FarFromInt = StatusNonPhysic(ToDamageNonPhysic(Immediate, Target), Target)
-        DMG = CInt(FarFromInt)
+        Damage = StatusNonPhysic(ToDamageNonPhysic(Immediate, Target), Target)
+        DMG = CInt(Damage)
         Target.HP -= CInt(DMG)
         Return True
     End Function
     Public Function AtkNonPhysical(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofstrikes As Int32, ByVal Multiplier As Int32, ByVal ElemAtk As ElementAttack) As Boolean
         Dim Immediate, DMG As Int32
-        Dim FarFromInt As Double
+        Dim Damage As Double
         Immediate = MakeStrike(Numberofstrikes, Ri) * Multiplier
-        FarFromInt = StatusNonPhysic(ToDamageNonPhysic(Immediate, Target), Target)
+        Damage = StatusNonPhysic(ToDamageNonPhysic(Immediate, Target), Target)
         Dim ElemSensitivity As Single
         If ElemAtk = ElementAttack.Fire Then
             ' ElemDef - 128 + StrapElemDef is Integer arithmetic. CByte throws OverflowException
@@ -519,19 +519,19 @@ Namespace Island
         Else : ElemSensitivity = 1
         End If
         ' A negative sensitivity turns damage into healing through the HP setter.
-        FarFromInt *= ElemSensitivity
-        DMG = CInt(FarFromInt)
+        Damage *= ElemSensitivity
+        DMG = CInt(Damage)
         Target.HP -= CInt(DMG)
         Return True
     End Function
     Public Function DrainHP(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofstrikes As Int32) As Boolean
         Dim Immediate, DMG As Int32
-        Dim FarFromInt As Double
+        Dim Damage As Double
         Immediate = MakeStrike(Numberofstrikes, Ri)
         ' Drain uses StatusAlterOfDamage, so Rage and AutoDefense apply, not Reflection and
         ' AutoBlock.
-        FarFromInt = StatusAlterOfDamage(ToDamageNonPhysic(Immediate, Target), Target)
-        DMG = CInt(FarFromInt)
+        Damage = StatusAlterOfDamage(ToDamageNonPhysic(Immediate, Target), Target)
+        DMG = CInt(Damage)
         Target.HP -= CInt(DMG)
         ' The drainer gains the full DMG even when the target had less HP: a target at 10 taking
         ' 50 still gives 50, clamped at MaxHP.

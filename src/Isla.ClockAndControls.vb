@@ -200,8 +200,8 @@ Partial Public Class Isla
 
         ' The map is repainted around the current tile before moving, so the sprite is erased from
         ' its old spot.
-        Dim HIJO As Rectangle = Map.GetCloseRectangle(Self.Tilelocation)
-        GFX.DrawImage(MapPic, HIJO, HIJO, GraphicsUnit.Pixel)
+        Dim HeroTile As Rectangle = Map.GetCloseRectangle(Self.Tilelocation)
+        GFX.DrawImage(MapPic, HeroTile, HeroTile, GraphicsUnit.Pixel)
 
         ' The counters and the Occupants entry change only when Move reports 1. Shift picks the
         ' run counter (2) over the walk counter (4).

@@ -120,48 +120,48 @@ Partial Public Class Isla
     End Sub
 
     ''' <summary>
-    ''' The first KeyPress in prompt mode only sets ah and is not typed. Every exit from the prompt
-    ''' clears ah, so each new prompt skips one key again.
+    ''' The first KeyPress in prompt mode only sets FirstKeySkipped and is not typed. Every exit
+    ''' from the prompt clears it, so each new prompt skips one key again.
     ''' </summary>
-    Dim ah As Boolean
+    Dim FirstKeySkipped As Boolean
     'Text entry for filename keys
     Private Sub Isla_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress     'Handles only text typing for filenames
         If MyMode = Dispmode.FilenamePrompt Then
-            If ah Then
-                Dim Nu As Integer = Convert.ToInt32(e.KeyChar)
+            If FirstKeySkipped Then
+                Dim CharCode As Integer = Convert.ToInt32(e.KeyChar)
                 ' Only ASCII letters and digits are taken, up to 16 characters, and .pii is
                 ' appended to form the file name.
-                If Nu >= 65 AndAlso Nu <= 90 AndAlso Filename.Length < 16 Then           'Uppercase letters
+                If CharCode >= 65 AndAlso CharCode <= 90 AndAlso Filename.Length < 16 Then           'Uppercase letters
                     Filename &= e.KeyChar
                     Boombox.PlayQuickWave(Application.StartupPath & "\Button 2.wav")
                     ' Any edit resets PromptScreen, dropping a pending overwrite confirmation or a
                     ' missing-file state.
                     PromptScreen = 0
-                ElseIf Nu >= 97 AndAlso Nu <= 122 AndAlso Filename.Length < 16 Then          'Lowercase letters
+                ElseIf CharCode >= 97 AndAlso CharCode <= 122 AndAlso Filename.Length < 16 Then          'Lowercase letters
                     Filename &= e.KeyChar
                     Boombox.PlayQuickWave(Application.StartupPath & "\Button 2.wav")
                     PromptScreen = 0
-                ElseIf Nu >= 48 AndAlso Nu <= 57 AndAlso Filename.Length < 16 Then               'numbers
+                ElseIf CharCode >= 48 AndAlso CharCode <= 57 AndAlso Filename.Length < 16 Then               'numbers
                     Filename &= e.KeyChar
                     Boombox.PlayQuickWave(Application.StartupPath & "\Button 2.wav")
                     PromptScreen = 0
-                ElseIf Nu = 8 Then     'Backspace
+                ElseIf CharCode = 8 Then     'Backspace
                     If Filename.Length > 0 Then
                         Filename = Filename.Substring(0, Filename.Length - 1)
                         Boombox.PlayQuickWave(Application.StartupPath & "\bootstep.wav")
                     End If
                     PromptScreen = 0
-                ElseIf Nu = 27 Then    'Escape key
+                ElseIf CharCode = 27 Then    'Escape key
                     MyMode = Dispmode.MapScreen
                     PresentMap()
-                    ah = False
-                ElseIf Nu = 13 Then   'Enter key is hit
+                    FirstKeySkipped = False
+                ElseIf CharCode = 13 Then   'Enter key is hit
                     If LoadPrompt Then       'Is being asked what game to load.
                         ' Enter on an empty name cancels, for both loading and saving.
                         If Filename.Length = 0 Then
                             MyMode = Dispmode.MapScreen
                             PresentMap()
-                            ah = False
+                            FirstKeySkipped = False
                         ElseIf Not IO.File.Exists(Application.StartupPath & "\" & Filename & ".pii") Then
                             PromptScreen = 2
                             Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
@@ -170,13 +170,13 @@ Partial Public Class Isla
                             ' Resets the load fade counter to 0 before switching to LoadingGame.
                             NewGameFade(True)
                             MyMode = Dispmode.LoadingGame
-                            ah = False
+                            FirstKeySkipped = False
                         End If
                     Else                    'Is being asked of what file name to save the game.
                         If Filename.Length = 0 Then
                             MyMode = Dispmode.MapScreen
                             PresentMap()
-                            ah = False
+                            FirstKeySkipped = False
                         ElseIf IO.File.Exists(Application.StartupPath & "\" & Filename & ".pii") Then
                             ' Saving over an existing file takes two Enter presses. The first sets
                             ' PromptScreen to 1 and the second saves.
@@ -185,7 +185,7 @@ Partial Public Class Isla
                                 Boombox.PlayQuickWave(Application.StartupPath & "\Power Up 2.wav")
                                 MyMode = Dispmode.MapScreen
                                 PresentMap()
-                                ah = False
+                                FirstKeySkipped = False
                                 PromptScreen = 0
                             Else
                                 PromptScreen = 1
@@ -195,12 +195,12 @@ Partial Public Class Isla
                             Boombox.PlayQuickWave(Application.StartupPath & "\Power Up 2.wav")
                             MyMode = Dispmode.MapScreen
                             PresentMap()
-                            ah = False
+                            FirstKeySkipped = False
                         End If
                     End If
                 End If
             Else
-                ah = True
+                FirstKeySkipped = True
             End If
         End If
     End Sub
@@ -210,17 +210,17 @@ Partial Public Class Isla
     End Sub
 
     '#### Screens ####
-    Dim aa As Integer
+    Dim SplashFramesPassed As Integer
     Private Sub SplashScreen(ByVal Reset As Boolean)
         If Reset Then
-            aa = 0
+            SplashFramesPassed = 0
         Else
-            ' aa is a frame counter advanced once per call. Only the listed frames draw; the rest
+            ' SplashFramesPassed counts the calls. Only the listed frames draw; the rest
             ' just count.
-            Select Case (aa)
+            Select Case SplashFramesPassed
                 ' Black turns to cyan: frame 56 gives 0,224,224.
                 Case 0, 4, 8, 12, 16, 20, 24, 28, 32, 36, 40, 44, 48, 52, 56
-                    Darkener.Color = Color.FromArgb(0, aa << 2, aa << 2)
+                    Darkener.Color = Color.FromArgb(0, SplashFramesPassed << 2, SplashFramesPassed << 2)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                 Case 64
                     Darkener.Color = Color.FromArgb(0, 255, 255)
@@ -238,10 +238,10 @@ Partial Public Class Isla
                 Case 280
                     GFX.DrawString("Antemano, a town in the country of Beregen, in the Southern Hemisphere.", Me.Font, Brushes.White, New RectangleF(150, 115, 300, 180))
                 Case 296, 300, 304, 308, 312, 316, 320, 324, 328, 332, 336, 340, 344, 348, 352
-                    ' Alpha 1439 - 4*aa falls from 255 at frame 296 to 31 at frame 352, revealing
+                    ' Alpha 1439 - 4 * frame falls from 255 at frame 296 to 31 at frame 352, revealing
                     ' the globe. A frame outside this range puts alpha outside 0..255, and
                     ' FromArgb throws.
-                    Darkener.Color = Color.FromArgb(1439 - (aa << 2), Color.Black)
+                    Darkener.Color = Color.FromArgb(1439 - (SplashFramesPassed << 2), Color.Black)
                     GFX.DrawImageUnscaled(Globepic, 100, 50)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                     GFX.DrawString("August 19, 1989.", Me.Font, Brushes.White, 150, 100)
@@ -255,10 +255,10 @@ Partial Public Class Isla
                     GFX.DrawLine(Pens.Orange, 259, 304, 259, 309)
                     GFX.DrawLine(Pens.Orange, 252, 302, 257, 302)
                     GFX.DrawLine(Pens.Orange, 261, 302, 266, 302)
-                ' Alpha 4*aa - 1680 rises from 0 at frame 420 to 224 at frame 476, fading the globe
+                ' Alpha 4 * frame - 1680 rises from 0 at frame 420 to 224 at frame 476, fading the globe
                 ' out.
                 Case 420, 424, 428, 432, 436, 440, 444, 448, 452, 456, 460, 464, 468, 472, 476
-                    Darkener.Color = Color.FromArgb((aa << 2) - 1680, Color.Black)
+                    Darkener.Color = Color.FromArgb((SplashFramesPassed << 2) - 1680, Color.Black)
                     GFX.DrawImageUnscaled(Globepic, 100, 50)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                     GFX.DrawEllipse(Pens.Red, New Rectangle(255, 298, 8, 8))
@@ -274,21 +274,21 @@ Partial Public Class Isla
                     Boombox.PlayMusic(MusicPath & "\Antemano.mid")
                     ActiveEvent = 1
             End Select
-            aa += 1
+            SplashFramesPassed += 1
         End If
     End Sub
 
-    Private ab As Integer
+    Private NewGameFramesPassed As Integer
     Private Sub NewGameFade(ByVal Reset As Boolean)
         If Reset Then
-            ab = 0
+            NewGameFramesPassed = 0
         Else
-            ' ab counts frames like aa. Loading, starting the thread and joining it must stay in
+            ' NewGameFramesPassed counts the calls. Loading, starting the thread and joining it must stay in
             ' this order at frames 48, 50 and 56.
-            Select Case (ab)
+            Select Case NewGameFramesPassed
                 Case 0, 4, 8, 12, 16, 20, 24, 28
-                    ' Alpha 16 + 8*ab darkens from 16 at frame 0 to 240 at frame 28.
-                    Darkener.Color = Color.FromArgb(16 + (ab << 3), Color.Black)
+                    ' Alpha 16 + 8 * frame darkens from 16 at frame 0 to 240 at frame 28.
+                    Darkener.Color = Color.FromArgb(16 + (NewGameFramesPassed << 3), Color.Black)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                     MapScreen(False)
                 Case 32, 36, 40, 44
@@ -309,19 +309,19 @@ Partial Public Class Isla
                     th.Join()
                 Case 64, 68, 72, 76, 80, 84, 88, 92
                     PresentMap()
-                    ' Alpha 752 - 8*ab lightens from 240 at frame 64 to 16 at frame 92.
-                    Darkener.Color = Color.FromArgb(752 - (ab << 3), Color.Black)
+                    ' Alpha 752 - 8 * frame lightens from 240 at frame 64 to 16 at frame 92.
+                    Darkener.Color = Color.FromArgb(752 - (NewGameFramesPassed << 3), Color.Black)
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
                 Case 96
                     PresentMap()
                     MapScreen(False)
                     MyMode = Dispmode.MapScreen
             End Select
-            ab += 1
+            NewGameFramesPassed += 1
         End If
     End Sub
 
-    Private al As Boolean
+    Private OtherFoot As Boolean
 
     'mapscreen
     Private Sub MapScreen(ByVal charmove As Boolean)
@@ -349,9 +349,9 @@ Partial Public Class Isla
             r.Width += 16
             r.Height += 16
             GFX.DrawImage(MapPic, r, r, GraphicsUnit.Pixel)
-            If al Then
+            If OtherFoot Then
                 ' Shift binds looser than minus, so the column is (4 - Walk) * 16. That gives
-                ' frames 0-3 when al is set and 4-7 otherwise. Walking rows start 96 below the
+                ' frames 0-3 when OtherFoot is set and 4-7 otherwise. Walking rows start 96 below the
                 ' idle rows.
                 Dim dr As Rectangle = New Rectangle(4 - Walk << 4, 24 * Convert.ToInt32(Self.Heading) + 96, 16, 24)
                 r = dr
@@ -362,9 +362,9 @@ Partial Public Class Isla
             Walk -= 1
             If Walk = 0 Then
                 TransfertoAvailableEvent()
-                ' al flips after each completed step, so successive steps use alternate frame
+                ' OtherFoot flips after each completed step, so successive steps use alternate frame
                 ' sets.
-                al = Not al
+                OtherFoot = Not OtherFoot
                 ' A map exit is checked before tile 47 and before any further step.
                 If OnMapExiter() Then
                     MyMode = Dispmode.FadeToNextMap
@@ -414,8 +414,8 @@ Partial Public Class Isla
             r.Width += 16
             r.Height += 16
             GFX.DrawImage(MapPic, r, r, GraphicsUnit.Pixel)
-            If al Then
-                ' Run 2 then 1 gives columns 0 and 32 (frames 0 and 2), or 64 and 96 when al is
+            If OtherFoot Then
+                ' Run 2 then 1 gives columns 0 and 32 (frames 0 and 2), or 64 and 96 when OtherFoot is
                 ' clear.
                 Dim dr As Rectangle = New Rectangle(4 - (Run << 1) << 4, 24 * Convert.ToInt32(Self.Heading) + 96, 16, 24)
                 r = dr
@@ -426,7 +426,7 @@ Partial Public Class Isla
             Run -= 1
             If Run = 0 Then
                 TransfertoAvailableEvent()
-                al = Not al
+                OtherFoot = Not OtherFoot
                 If OnMapExiter() Then
                     MyMode = Dispmode.FadeToNextMap
                     FadeMap(True)

@@ -214,12 +214,12 @@ Partial Public Class Isla
     End Function
 
     Private Sub FadeMap(ByVal Reset As Boolean)
-        ' ac becomes 0 after the increment at the end, so the next call draws tick 0. Only even
+        ' The count becomes 0 after the increment at the end, so the next call draws tick 0. Only even
         ' ticks draw; the others just advance the count.
         If Reset Then
-            ac = -1
+            FadeFramesPassed = -1
         Else
-            Select Case ac
+            Select Case FadeFramesPassed
                 Case 0
                     PresentMap() 'Don't cheat by using the graphics card
                     GFX.DrawImage(Sprites, New Rectangle(Self.XLocation << 4, (Self.YLocation << 4) - 8, 16, 24), New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
@@ -304,7 +304,7 @@ Partial Public Class Isla
                     End If
             End Select
         End If
-        ac += 1
+        FadeFramesPassed += 1
     End Sub
 
     Private Sub DrawMapAndSwitch()

@@ -371,8 +371,8 @@ Partial Public Class Isla
         End If
     End Function
     Private Sub ResetSpeedList()
-        Dim temp(18) As Integer 'This tool could not find a way to sort dual-array
-        Dim Znowparts As Integer
+        Dim temp(18) As Integer
+        Dim Living As Integer
         Dim Inc As Integer
         ' The team sizes are recounted here from living fighters. Battlers_KOd then lowers them
         ' and ends the battle when either reaches zero.
@@ -385,20 +385,20 @@ Partial Public Class Isla
         For Inc = 1 To 10
             If Battlers.PickFighter(Inc) IsNot Nothing AndAlso Not _
              Battlers.PickFighter(Inc).KnockedOut Then
-                temp(Znowparts + Extra) = Inc
-                Speedlist(Znowparts + Extra) = Battlers.PickFighter(Inc).Speed
+                temp(Living + Extra) = Inc
+                Speedlist(Living + Extra) = Battlers.PickFighter(Inc).Speed
                 If Inc < 5 Then
                     GoodTeamSize += 1
                 Else
                     EnemyTeamSize += 1
                 End If
-                Znowparts += 1
+                Living += 1
                 ' A Quick fighter gets a second entry at half speed, so it acts twice per round.
                 ' Example: slot 1 at speed 12 with Quick and slot 5 at speed 20 give the keys 12,
                 ' 6 and 20, and the turn order 5, 1, 1.
                 If Battlers.PickFighter(Inc)(StatusEffects.Quick) Then
-                    temp(Znowparts + Extra) = Inc
-                    Speedlist(Znowparts + Extra) = Battlers.PickFighter(Inc).Speed \ 2
+                    temp(Living + Extra) = Inc
+                    Speedlist(Living + Extra) = Battlers.PickFighter(Inc).Speed \ 2
                     Extra += 1
                 End If
             End If
@@ -406,10 +406,10 @@ Partial Public Class Isla
         ' Speedlist holds the speeds here and temp holds the slot numbers. Sorting by speed
         ' carries the slots along, and reversing them puts the fastest slot first. Array.Sort is
         ' not stable, so equal speeds come out in no fixed order.
-        Array.Sort(Speedlist, temp, 0, Znowparts + Extra)
-        Array.Reverse(temp, 0, Znowparts + Extra)
-        ReDim Speedlist(Znowparts + Extra - 1)
-        Array.Copy(temp, Speedlist, Znowparts + Extra)
+        Array.Sort(Speedlist, temp, 0, Living + Extra)
+        Array.Reverse(temp, 0, Living + Extra)
+        ReDim Speedlist(Living + Extra - 1)
+        Array.Copy(temp, Speedlist, Living + Extra)
     End Sub
     Private Sub Attack(ByVal Skill As Skills)
         'Here a large section of subroutine Part 2: Fight() was put
@@ -459,21 +459,21 @@ Partial Public Class Isla
                 ' knocked-out ones included, and HitTarget keeps only the result for the last
                 ' slot.
                 If CurTarget <= 4 Then
-                    Dim Weirdo As Integer
-                    For Weirdo = 1 To 4
-                        If Battlers.PickFighter(Weirdo) IsNot Nothing Then
+                    Dim Slot As Integer
+                    For Slot = 1 To 4
+                        If Battlers.PickFighter(Slot) IsNot Nothing Then
                             HitTarget = Battlers.PickFighter(CurSource).AtkNonPhysical( _
-                             Battlers.PickFighter(Weirdo), Ri, 5, 1, ElementAttack.Wind)
+                             Battlers.PickFighter(Slot), Ri, 5, 1, ElementAttack.Wind)
                         End If
-                    Next Weirdo
+                    Next Slot
                 Else
-                    Dim Weirdo As Integer
-                    For Weirdo = 5 To 10
-                        If Battlers.PickFighter(Weirdo) IsNot Nothing Then
+                    Dim Slot As Integer
+                    For Slot = 5 To 10
+                        If Battlers.PickFighter(Slot) IsNot Nothing Then
                             HitTarget = Battlers.PickFighter(CurSource).AtkNonPhysical( _
-                             Battlers.PickFighter(Weirdo), Ri, 5, 1, ElementAttack.Wind)
+                             Battlers.PickFighter(Slot), Ri, 5, 1, ElementAttack.Wind)
                         End If
-                    Next Weirdo
+                    Next Slot
 
                 End If
 

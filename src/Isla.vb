@@ -298,7 +298,7 @@ Partial Public Class Isla
     ' Keeps track of progress
     Private Progress As Integer, Musicpos As Double
     ' Frame counters of FadeMap and the battle's closing screens, FadeMap's target tile
-    Private ac As Integer, VictoryFramesPassed As Integer, DefeatFramesPassed As Integer, ReturnFramesPassed As Integer
+    Private FadeFramesPassed As Integer, VictoryFramesPassed As Integer, DefeatFramesPassed As Integer, ReturnFramesPassed As Integer
     Private n As Island.TileBasisFormat.TileLocation
     ' Width of the skill name shown, and a line's slope and intercept for skill animations
     Private TextLen As Single, SlopeIntercept As Double()
