@@ -452,7 +452,7 @@ Namespace Island
         Damage = TryCriticalHit(Target, Damage, Ri)
         Damage = StatusAlterOfDamage(Damage, Target)
         DMG = CInt(Damage)
-        Target.HP -= CInt(DMG)
+        Target.HP -= DMG
     End Sub
     Public Sub AttackFighter(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofhits As Int32, ByVal Multiplier As Int32, _
                             ByVal StatusAilment As StatusEffects, ByVal PercentChance As Single)
@@ -481,7 +481,7 @@ Namespace Island
         Damage = TryCriticalHit(Target, Damage, Ri)
         Damage = StatusAlterOfDamage(Damage, Target)
         DMG = CInt(Damage)
-        Target.HP -= CInt(DMG)
+        Target.HP -= DMG
     End Sub
     Public Function AtkNonPhysical(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofstrikes As Int32, ByVal Multiplier As Int32) As Boolean
         Dim Immediate, DMG As Int32
@@ -489,7 +489,7 @@ Namespace Island
         Immediate = MakeStrike(Numberofstrikes, Ri) * Multiplier
         Damage = StatusNonPhysic(ToDamageNonPhysic(Immediate, Target), Target)
         DMG = CInt(Damage)
-        Target.HP -= CInt(DMG)
+        Target.HP -= DMG
         Return True
     End Function
     Public Function AtkNonPhysical(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofstrikes As Int32, ByVal Multiplier As Int32, ByVal ElemAtk As ElementAttack) As Boolean
@@ -521,7 +521,7 @@ Namespace Island
         ' A negative sensitivity turns damage into healing through the HP setter.
         Damage *= ElemSensitivity
         DMG = CInt(Damage)
-        Target.HP -= CInt(DMG)
+        Target.HP -= DMG
         Return True
     End Function
     Public Function DrainHP(ByVal Target As Fighter, ByVal Ri As Random, ByVal Numberofstrikes As Int32) As Boolean
@@ -532,7 +532,7 @@ Namespace Island
         ' AutoBlock.
         Damage = StatusAlterOfDamage(ToDamageNonPhysic(Immediate, Target), Target)
         DMG = CInt(Damage)
-        Target.HP -= CInt(DMG)
+        Target.HP -= DMG
         ' The drainer gains the full DMG even when the target had less HP: a target at 10 taking
         ' 50 still gives 50, clamped at MaxHP.
         Me.HP += DMG
@@ -646,7 +646,7 @@ Namespace Island
     End Sub
     Public Sub ResetStrap()
         'USED FOR SAFETY
-        StrapElemDef = New Byte() {CByte(128), CByte(128), CByte(128), CByte(128), CByte(128), CByte(128)}
+        StrapElemDef = New Byte() {128, 128, 128, 128, 128, 128}
         StrapEvade = 0 : StrapHitRatio = 0 : StrapSpeed = 0 : StrapStamina = 0 : StrapStatDef = New Byte(31) {} : StrapVigor = 0
     End Sub
     ''' <summary>

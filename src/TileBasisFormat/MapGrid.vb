@@ -847,7 +847,7 @@ Public Class MapGrid
         ' lineCurr is non-null here because the loop only exits on reaching the destination tile,
         ' so its runtime type gives a typed array for the cast below.
         Dim arr As Array = L.ToArray(lineCurr.GetType)
-        Return CType(CType(arr, Object), BackgroundTile())
+        Return CType(arr, BackgroundTile())
     End Function
     ''' <summary>
     ''' Pixel centre of the tile in final size. With 32-pixel tiles, tile (2,3) gives (80, 112).
