@@ -17,7 +17,7 @@ Partial Public Class Isla
             Case Is = 0
                 Walk = 0
                 Run = 0
-                If Evynts.Get(7) Then
+                If EventFlags.Get(7) Then
                     EventCounter = 27
                 End If
             Case Is = 2
@@ -78,13 +78,13 @@ Partial Public Class Isla
             Case Is = 28
                 PresentMap()
 
-                If Not Evynts.Get(7) Then
+                If Not EventFlags.Get(7) Then
                     Skypic = New Bitmap("sky4.bmp")
                     Landpic = New Bitmap("grd8.bmp")
                     FightingWith = Guard
                     ' Set before the battle, so a later run of step 28 ends the scene instead of
                     ' fighting again.
-                    Evynts.Set(7, True)
+                    EventFlags.Set(7, True)
                     EventCounter = 0
                     ActiveEvent = 0
                     SwitchToBattleMode(57)
@@ -101,7 +101,7 @@ Partial Public Class Isla
             Case Is = 0
                 PresentMap()
                 ' Turbines already on (flag 8): end at once and show the map.
-                If Evynts.Get(8) Then
+                If EventFlags.Get(8) Then
                     ActiveEvent = 0
                     EventCounter = 0
                     MapScreen(True)
@@ -109,11 +109,11 @@ Partial Public Class Isla
             Case Is = 2
                 ' Flag 9 is set only by the last step of Event17, so the turbines start only after
                 ' that scene has finished.
-                If Evynts.Get(9) Then
+                If EventFlags.Get(9) Then
                     Caption = New String() {"Turbines are now active.", Figh(0).IdentificativeLabel.Trim + ": Great, the dam is functional.", "Let's get back to the GSL station."}
                     Progress = 5
                     IsNight = True
-                    Evynts.Set(8, True)
+                    EventFlags.Set(8, True)
                     ' SND_LOOP keeps this playing until another PlaySound call replaces it, such
                     ' as any later PlayQuickWave.
                     Boombox.PlayQuickWave(Application.StartupPath & "\Big Machine loop.wav", Sonic2.SND_FILENAME Or Sonic2.SND_ASYNC Or Sonic2.SND_LOOP)
@@ -133,7 +133,7 @@ Partial Public Class Isla
         Select Case Ec
             Case Is = 0
                 PresentMap()
-                If Evynts.Get(9) Then
+                If EventFlags.Get(9) Then
                     ActiveEvent = 0
                     EventCounter = 0
                     MapScreen(True)
@@ -146,7 +146,7 @@ Partial Public Class Isla
                 MapScreen(False)
             Case Is = 4
                 ' Set on the last step, after the caption has been shown, not when it is built.
-                Evynts.Set(9, True)
+                EventFlags.Set(9, True)
                 ActiveEvent = 0
                 EventCounter = 0
         End Select
@@ -234,7 +234,7 @@ Partial Public Class Isla
         E = BR.ReadBytes(128)
         I = BR.ReadBytes(32)
         Chests = New BitArray(E)
-        Evynts = New BitArray(I)
+        EventFlags = New BitArray(I)
         Mystuff = New Inventory(BR)
         IsNight = BR.ReadBoolean
         ' The file stores elapsed seconds, so moving StartTime back lets the play clock carry on.
@@ -289,7 +289,7 @@ Partial Public Class Isla
         B = BitArrayToByteArray(Chests)
         BW.Write(B)
 
-        B = BitArrayToByteArray(Evynts)
+        B = BitArrayToByteArray(EventFlags)
         BW.Write(B)
 
         Mystuff.ToFile(BW)

@@ -565,7 +565,7 @@ Partial Public Class Isla
                 PresentMap()
                 MapScreen(False)
                 ' Bit 0 records that this scene has played. Nothing in this event reads it back.
-                Evynts.Set(0, True)
+                EventFlags.Set(0, True)
             Case 4
                 Me.Caption = New String() {"C. Sgt. Magee: OK, guys.  I don't know if you have noticed this during battle, but you might see one of your hits being much stronger than others.", _
                                            "This strong hit is what I like to call a critical hit.", _
@@ -597,7 +597,7 @@ Partial Public Class Isla
                 ' below, so swapping the two would skip the scene even the first time. When the
                 ' flag is already set, the event closes at once and the map is shown with
                 ' MapScreen(True) instead of False.
-                If Evynts.Get(1) = True Then
+                If EventFlags.Get(1) = True Then
                     Me.ActiveEvent = 0
                     Me.EventCounter = 0
                     MapScreen(True)
@@ -606,7 +606,7 @@ Partial Public Class Isla
                 End If
                 ' Bit 1 marks the cavern scene as seen. Bits 0 and 2 are set by EventThree and
                 ' EventFive.
-                Evynts.Set(1, True)
+                EventFlags.Set(1, True)
             Case 4
                 Me.Caption = New String() {"C. Sgt. Magee: There's the cave.", _
                                            "Calci: The cave?", _
@@ -667,7 +667,7 @@ Partial Public Class Isla
                 MapScreen(False)
                 ' Bit 2 is set at the first step, before the battle, so it is already set even if
                 ' the battle is lost.
-                Evynts.Set(2, True)
+                EventFlags.Set(2, True)
             Case 2
                 Boombox.PlayQuickWave(Application.StartupPath & "\bug 2.wav")
             Case 3

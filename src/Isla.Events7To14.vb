@@ -266,7 +266,7 @@ xyz:
     Private Sub EventTen(ByVal Ec As Integer)
         Select Case Ec
             Case 0
-                If Evynts.Get(3) Then
+                If EventFlags.Get(3) Then
                     EventCounter = 5
                     GoTo luma
                 End If
@@ -281,7 +281,7 @@ xyz:
                 MapScreen(False)
             Case 6
                 ' Flag 3 records that this briefing has been given.
-                Evynts.Set(3, True)
+                EventFlags.Set(3, True)
                 ActiveEvent = 0
                 EventCounter = 0
                 PresentMap()
@@ -300,14 +300,14 @@ luma:
             Case 2
                 ' The battle also requires story progress 3, which is set by the morning scene in
                 ' EventNine.
-                If Not Evynts.Get(4) AndAlso Progress = 3 Then
+                If Not EventFlags.Get(4) AndAlso Progress = 3 Then
                     Skypic = New Bitmap("sky4.bmp") : Landpic = New Bitmap("grd7.bmp")
 
                     EventCounter = 0
                     ActiveEvent = 0
                     ' Flag 4 makes this battle happen only once. Later runs take the else branch
                     ' and just end the event.
-                    Evynts.Set(4, True)
+                    EventFlags.Set(4, True)
 
                     SwitchToBattleMode(32)
                     Boombox.PlayMusic(MusicPath & "\Aerodynamic.mid")
@@ -516,7 +516,7 @@ xxy:
                 PresentMap()
 
 
-                If Evynts.Get(5) Then
+                If EventFlags.Get(5) Then
                     ActiveEvent = 0
                     EventCounter = 0
                     MapScreen(True)
@@ -576,14 +576,14 @@ xxy:
 
                 ' The flag is checked again here, because the Select keeps stepping even after
                 ' step 0 has cleared the counters.
-                If Not Evynts.Get(5) Then
+                If Not EventFlags.Get(5) Then
                     Skypic = New Bitmap("sky4.bmp") : Landpic = New Bitmap("grd8.bmp")
 
                     EventBin.Remove(AlexGuard)
                     FightingWith = AlexGuard
                     ' The flag is set before the battle starts, so the else branch handles any
                     ' later run. Step 0 then ends the event at once.
-                    Evynts.Set(5, True)
+                    EventFlags.Set(5, True)
 
                     EventCounter = 0
                     ActiveEvent = 0
@@ -610,7 +610,7 @@ xyy:
 
                 ' This fight needs the first guard beaten (flag 5) and itself not yet fought (flag
                 ' 6). Otherwise the event ends on its first step.
-                If Evynts.Get(6) OrElse Not Evynts.Get(5) Then
+                If EventFlags.Get(6) OrElse Not EventFlags.Get(5) Then
                     ActiveEvent = 0
                     EventCounter = 0
                     MapScreen(True)
@@ -625,7 +625,7 @@ xyy:
 
                 ' This rechecks the flags, because the steps in between still run if the event was
                 ' not ended at step 0.
-                If Not Evynts.Get(6) AndAlso Evynts.Get(5) Then
+                If Not EventFlags.Get(6) AndAlso EventFlags.Get(5) Then
 
                     Skypic = New Bitmap("sky4.bmp") : Landpic = New Bitmap("grd8.bmp")
                     ' The opponent is whatever sits at index 0, so it has to be read before
@@ -634,7 +634,7 @@ xyy:
                     If EventBin.Count = 0 Then AddOccToBoth(New TileBasisFormat.MapCursor(19, 3, 256, Self.Boundary, 21, 56))
                     FightingWith = EventBin(0, False)
                     EventBin.RemoveAt(0)
-                    Evynts.Set(6, True)
+                    EventFlags.Set(6, True)
 
                     EventCounter = 0
                     ActiveEvent = 0

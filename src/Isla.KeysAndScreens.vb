@@ -473,8 +473,8 @@ Partial Public Class Isla
 
     Private Sub TransfertoAvailableEvent()
         ' This is checked only when a step finishes, and the first match wins. Triggers gated by
-        ' an Evynts bit fire only while that bit is clear.
-        If MapID = 48 AndAlso Self.XLocation = 3 AndAlso Not Evynts.Get(1) Then
+        ' an EventFlags bit fire only while that bit is clear.
+        If MapID = 48 AndAlso Self.XLocation = 3 AndAlso Not EventFlags.Get(1) Then
             ActiveEvent = 4
         ElseIf MapID = 26 AndAlso Self.XLocation = 12 AndAlso Progress = 0 Then
             ActiveEvent = 6
@@ -486,15 +486,15 @@ Partial Public Class Isla
             ActiveEvent = 7
         ElseIf MapID = 96 AndAlso Self.At(7, 1) AndAlso Progress = 3 Then
             ActiveEvent = 11
-        ElseIf MapID = 144 AndAlso Self.XLocation = 9 AndAlso Not Evynts.Get(5) Then
+        ElseIf MapID = 144 AndAlso Self.XLocation = 9 AndAlso Not EventFlags.Get(5) Then
             ActiveEvent = 13
-        ElseIf MapID = 144 AndAlso (Self.XLocation = 6 OrElse Self.XLocation = 12) AndAlso Not Evynts.Get(6) AndAlso Evynts.Get(5) Then
+        ElseIf MapID = 144 AndAlso (Self.XLocation = 6 OrElse Self.XLocation = 12) AndAlso Not EventFlags.Get(6) AndAlso EventFlags.Get(5) Then
             ActiveEvent = 14
-        ElseIf MapID = 145 AndAlso Self.YLocation = 7 AndAlso Not Evynts.Get(7) Then 'Should be 99 % of the way working when complete.
+        ElseIf MapID = 145 AndAlso Self.YLocation = 7 AndAlso Not EventFlags.Get(7) Then 'Should be 99 % of the way working when complete.
             ActiveEvent = 15
-        ElseIf MapID = 145 AndAlso Self.At(9, 3) AndAlso Not Evynts.Get(8) Then
+        ElseIf MapID = 145 AndAlso Self.At(9, 3) AndAlso Not EventFlags.Get(8) Then
             ActiveEvent = 16
-        ElseIf MapID = 140 AndAlso Self.At(17, 9) AndAlso Not Evynts.Get(9) Then
+        ElseIf MapID = 140 AndAlso Self.At(17, 9) AndAlso Not EventFlags.Get(9) Then
             ActiveEvent = 17
         ElseIf MapID = 133 AndAlso Self.At(25, 16) Then
             ' Both step counters are zeroed so no further step follows this trigger.

@@ -285,13 +285,13 @@ Partial Public Class Isla
                     PresentMap() 'Don't cheat by using the graphics card
                     GFX.DrawImage(Sprites, New Rectangle(Self.XLocation << 4, (Self.YLocation << 4) - 8, 16, 24), New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                     MyMode = Dispmode.MapScreen
-                    ' The first matching map and progress pair wins. The Evynts flags keep the
+                    ' The first matching map and progress pair wins. The EventFlags flags keep the
                     ' events for maps 44 and 51 from starting again.
                     If Progress = 0 AndAlso MapID = 16 Then
                         ActiveEvent = 2
-                    ElseIf Progress = 1 AndAlso Not Evynts.Get(0) AndAlso MapID = 44 Then
+                    ElseIf Progress = 1 AndAlso Not EventFlags.Get(0) AndAlso MapID = 44 Then
                         ActiveEvent = 3
-                    ElseIf Progress = 1 AndAlso Not Evynts.Get(2) AndAlso MapID = 51 Then
+                    ElseIf Progress = 1 AndAlso Not EventFlags.Get(2) AndAlso MapID = 51 Then
                         ActiveEvent = 5
                     ElseIf MapID = 86 AndAlso Progress = 1 Then
                         ActiveEvent = 8

@@ -288,7 +288,7 @@ Partial Public Class Isla
 #Region "Game-play Data"
 
     ' Stuff opened, gotten, treasure: bit sequence
-    Private Chests As BitArray, Evynts As BitArray
+    Private Chests As BitArray, EventFlags As BitArray
     ''' <summary>
     ''' Figh(3) holds four fighters, indices 0 to 3, matching GOODTEAMMAXSIZE.
     ''' </summary>
@@ -381,7 +381,7 @@ Partial Public Class Isla
         ' One bit per chest, indices 0 to 1023. All start False.
         Chests = New BitArray(NUMCHESTS, False)
         ' One bit per event, indices 0 to 255. All start False.
-        Evynts = New BitArray(NUMEVENTS, False)
+        EventFlags = New BitArray(NUMEVENTS, False)
         Mystuff = New Inventory
         ' GetNames returns names ordered by underlying value. ItemNames(CInt(item)) matches only
         ' while the enum values run 0, 1, 2 and so on with no gaps.

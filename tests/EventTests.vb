@@ -66,7 +66,7 @@ Public Class EventTests
             Assert.Equal(11, G("ActiveEvent"))
             G.RunEvent()
             Assert.Equal(Dispmode.SegToBattle, G.Mode)
-            Assert.True(CType(G("Evynts"), BitArray)(4))
+            Assert.True(CType(G("EventFlags"), BitArray)(4))
             BattleTests.Fight(G, Dispmode.MapScreen, Keys.Enter, Keys.W)
             G.StepHero(Keys.Left)
             G.StepHero(Keys.Right)

@@ -57,7 +57,7 @@ Public Class SaveLoadTests
         Using G As New Game
             G.StartPlaying()
             G.Place(0, 6, 6)
-            CType(G("Evynts"), BitArray)(5) = True
+            CType(G("EventFlags"), BitArray)(5) = True
             SaveAs(G, "guard")
         End Using
         Using G As New Game
@@ -70,7 +70,7 @@ Public Class SaveLoadTests
             Assert.Equal(14, G("ActiveEvent"))
             G.RunEvent()
             Assert.Equal(Dispmode.SegToBattle, G.Mode)
-            Assert.True(CType(G("Evynts"), BitArray)(6))
+            Assert.True(CType(G("EventFlags"), BitArray)(6))
             Assert.Equal(CType(G("Enemies"), ArrayList)(21).IDNumber, BattleTests.Battlers(G).PickFighter(5).IDNumber)
         End Using
         IO.File.Delete("guard.pii")
