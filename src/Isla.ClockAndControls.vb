@@ -418,7 +418,7 @@ Partial Public Class Isla
                 Boombox.PlayQuickWave(Application.StartupPath & "\Thip.wav")
             ElseIf ek = Keys.Right OrElse ek = Keys.Enter Then
                 If MnSelIndex = 3 Then '//Run away
-                    TestRun(True)
+                    TryToRun(True)
                 ElseIf MnSelIndex = 1 AndAlso (Battlers.PickFighter(CurSource).Status And StatusEffects.Irregular) = StatusEffects.Irregular Then
                     Boombox.PlayQuickWave(Application.StartupPath & "\walk.wav")
                 Else

@@ -380,7 +380,7 @@ Partial Public Class Isla
         GoodTeamSize = 0
         Dim Extra As Integer
         ' Speedlist first serves as the sort-key buffer. Afterwards it is replaced by slot
-        ' numbers, which is what NextSpeedyFighter and TestRun read.
+        ' numbers, which is what NextSpeedyFighter and TryToRun read.
         ReDim Speedlist(19)
         For Inc = 1 To 10
             If Battlers.PickFighter(Inc) IsNot Nothing AndAlso Not _
@@ -526,35 +526,35 @@ Partial Public Class Isla
             End If
         End If
     End Sub
-    Private Sub TestRun(ByVal GoodRunning As Boolean)
+    Private Sub TryToRun(ByVal GoodRunning As Boolean)
         ' Evasion Star power-based 
         'Put the lowest-level one on radi or some other level up/level off flow plan...
         'High evasion streaks are never long at all.  maintenance is difficult.
-        Dim SlowestGood As Integer
-        Dim SlowestMon As Integer
+        Dim FastestGood As Integer
+        Dim FastestMon As Integer
         Dim SummedEnemflees As Integer
         Dim SummedHeroflees As Integer
         Dim BossDetect As Boolean
-        Dim SpeedLevl As Integer
+        Dim Slot As Integer
         Dim inc As Integer
         For inc = 0 To Speedlist.GetUpperBound(0)
             'Note: Speedlist--even when sorted in Attack() part 2=FightsFunc()--yields 
             'more accurate data than checking for the fastest individually in the lists
-            SpeedLevl = Speedlist(inc)   'the former ResetSpeedList.
+            Slot = Speedlist(inc)   'the former ResetSpeedList.
             ' Speedlist holds slot numbers here, not speeds, and slots below 5 are heroes. A Quick
             ' fighter appears twice and so counts twice in the sums.
-            If SpeedLevl < 5 Then
-                SummedHeroflees += Battlers.PickFighter(SpeedLevl).Speed
+            If Slot < 5 Then
+                SummedHeroflees += Battlers.PickFighter(Slot).Speed
                 ' This keeps the highest hero speed seen.
-                If SlowestGood < Battlers.PickFighter(SpeedLevl).Speed Then
-                    SlowestGood = Battlers.PickFighter(SpeedLevl).Speed
+                If FastestGood < Battlers.PickFighter(Slot).Speed Then
+                    FastestGood = Battlers.PickFighter(Slot).Speed
                 End If
             Else
-                SummedEnemflees += Battlers.PickFighter(SpeedLevl).Speed
-                If SlowestMon < Battlers.PickFighter(SpeedLevl).Speed Then
-                    SlowestMon = Battlers.PickFighter(SpeedLevl).Speed
+                SummedEnemflees += Battlers.PickFighter(Slot).Speed
+                If FastestMon < Battlers.PickFighter(Slot).Speed Then
+                    FastestMon = Battlers.PickFighter(Slot).Speed
                 End If
-                If Battlers.PickFighter(SpeedLevl)(StatusEffects.Boss) Then
+                If Battlers.PickFighter(Slot)(StatusEffects.Boss) Then
                     BossDetect = True
                 End If
             End If
@@ -567,8 +567,8 @@ Partial Public Class Isla
             RSCounter = RUNPROMPTSPEED
             ' Example: hero speeds 10 and 20 give 20 + 30 \ 5 = 26. With two heroes running, 26 /
             ' √2 ≈ 18.4 rounds to 18, so the roll is 0 to 17.
-            Dim EmInit As Integer = SlowestGood + SummedHeroflees \ 5
-            Dim BmInit As Integer = SlowestMon + SummedEnemflees \ 5
+            Dim EmInit As Integer = FastestGood + SummedHeroflees \ 5
+            Dim BmInit As Integer = FastestMon + SummedEnemflees \ 5
             Dim T1 As Integer
             Dim T2 As Integer
             If GoodRunning Then
