@@ -218,9 +218,9 @@ Partial Public Class Isla
                 If (Battlers.PickFighter(i).Status And StatusEffects.Confused) = StatusEffects.Confused Then
                     ' Each hero owns a 128-pixel-wide strip in Sprites, and the frame is taken
                     ' from x = (IDNumber-1)*128; for example, ID 3 starts at 256.
-                    GFX.DrawImage(Sprites, New Rectangle(Battlers.XOf(i), Battlers.YOf(i), -16, -24), (Battlers.PickFighter(i).IDNumber - 1) << 7, 0, 16, 24, GraphicsUnit.Pixel, Ia)
+                    GFX.DrawImage(Sprites, New Rectangle(Battlers.Xof(i), Battlers.Yof(i), -16, -24), (Battlers.PickFighter(i).IDNumber - 1) << 7, 0, 16, 24, GraphicsUnit.Pixel, Ia)
                 Else
-                    GFX.DrawImage(Sprites, New Rectangle(Battlers.XOf(i), Battlers.YOf(i), 16, 24), (Battlers.PickFighter(i).IDNumber - 1) << 7, 0, 16, 24, GraphicsUnit.Pixel, Ia)
+                    GFX.DrawImage(Sprites, New Rectangle(Battlers.Xof(i), Battlers.Yof(i), 16, 24), (Battlers.PickFighter(i).IDNumber - 1) << 7, 0, 16, 24, GraphicsUnit.Pixel, Ia)
                 End If
 
                 ' Ia is shared by every hero and monster. Gamma and matrix must be cleared after
@@ -230,14 +230,14 @@ Partial Public Class Isla
 
                 ' Each status icon is an 8x8 cell of Stati placed at its own offset around the
                 ' sprite's top-left corner, so several can show at once.
-                If (Battlers.PickFighter(i).Status And StatusEffects.Poisoned) = StatusEffects.Poisoned Then GFX.DrawImage(Stati, Battlers.XOf(i), Battlers.YOf(i), New Rectangle(0, 0, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.Asleep) = StatusEffects.Asleep Then GFX.DrawImage(Stati, Battlers.XOf(i) - 8, Battlers.YOf(i), New Rectangle(16, 0, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.Stopped) = StatusEffects.Stopped Then GFX.DrawImage(Stati, Battlers.XOf(i) - 8, Battlers.YOf(i) - 8, New Rectangle(0, 16, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.Paralyzed) = StatusEffects.Paralyzed Then GFX.DrawImage(Stati, Battlers.XOf(i) + 8, Battlers.YOf(i) + 8, New Rectangle(24, 0, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.Irregular) = StatusEffects.Irregular Then GFX.DrawImage(Stati, Battlers.XOf(i) + 8, Battlers.YOf(i) - 8, New Rectangle(8, 8, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.Dizziness) = StatusEffects.Dizziness Then GFX.DrawImage(Stati, Battlers.XOf(i), Battlers.YOf(i) + 8, New Rectangle(24, 8, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.Headache) = StatusEffects.Headache Then GFX.DrawImage(Stati, Battlers.XOf(i), Battlers.YOf(i) - 8, New Rectangle(0, 8, 8, 8), GraphicsUnit.Pixel)
-                If (Battlers.PickFighter(i).Status And StatusEffects.HeavyPoison) = StatusEffects.HeavyPoison Then GFX.DrawImage(Stati, Battlers.XOf(i) - 4, Battlers.YOf(i) - 4, New Rectangle(8, 16, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Poisoned) = StatusEffects.Poisoned Then GFX.DrawImage(Stati, Battlers.Xof(i), Battlers.Yof(i), New Rectangle(0, 0, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Asleep) = StatusEffects.Asleep Then GFX.DrawImage(Stati, Battlers.Xof(i) - 8, Battlers.Yof(i), New Rectangle(16, 0, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Stopped) = StatusEffects.Stopped Then GFX.DrawImage(Stati, Battlers.Xof(i) - 8, Battlers.Yof(i) - 8, New Rectangle(0, 16, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Paralyzed) = StatusEffects.Paralyzed Then GFX.DrawImage(Stati, Battlers.Xof(i) + 8, Battlers.Yof(i) + 8, New Rectangle(24, 0, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Irregular) = StatusEffects.Irregular Then GFX.DrawImage(Stati, Battlers.Xof(i) + 8, Battlers.Yof(i) - 8, New Rectangle(8, 8, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Dizziness) = StatusEffects.Dizziness Then GFX.DrawImage(Stati, Battlers.Xof(i), Battlers.Yof(i) + 8, New Rectangle(24, 8, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.Headache) = StatusEffects.Headache Then GFX.DrawImage(Stati, Battlers.Xof(i), Battlers.Yof(i) - 8, New Rectangle(0, 8, 8, 8), GraphicsUnit.Pixel)
+                If (Battlers.PickFighter(i).Status And StatusEffects.HeavyPoison) = StatusEffects.HeavyPoison Then GFX.DrawImage(Stati, Battlers.Xof(i) - 4, Battlers.Yof(i) - 4, New Rectangle(8, 16, 8, 8), GraphicsUnit.Pixel)
 
             End If
         Next
