@@ -234,7 +234,7 @@ Partial Public Class Isla
                     GFX.DrawImage(Sprites, New Rectangle(Self.XLocation << 4, (Self.YLocation << 4) - 8, 16, 24), New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                     ' LoadMap reads MapID as it stands after GetLinkingMap, so this call must come
                     ' first.
-                    n = GetLinkingMap(Self)
+                    LinkedTile = GetLinkingMap(Self)
                     LoadMap(MapID)
                     ' The new map is drawn on another thread while ticks 10 to 24 show only black
                     ' and the player.
@@ -243,31 +243,31 @@ Partial Public Class Isla
                     th.Start()
                 Case 10
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    ' The player slides toward n in eighths of the distance per two ticks. Going
+                    ' The player slides toward LinkedTile in eighths of the distance per two ticks. Going
                     ' from X 5 to 8, the offset is 6 px here, 24 px at tick 16, and 48 px (3
                     ' tiles) once MoveTo runs at tick 24.
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + ((n.TX - Self.XLocation) << 1), (Self.YLocation << 4) + ((n.TY - Self.YLocation) << 1) - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + ((LinkedTile.TX - Self.XLocation) << 1), (Self.YLocation << 4) + ((LinkedTile.TY - Self.YLocation) << 1) - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 12
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + ((n.TX - Self.XLocation) << 2), (Self.YLocation << 4) + ((n.TY - Self.YLocation) << 2) - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + ((LinkedTile.TX - Self.XLocation) << 2), (Self.YLocation << 4) + ((LinkedTile.TY - Self.YLocation) << 2) - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 14
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 6, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 6 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (LinkedTile.TX - Self.XLocation) * 6, (Self.YLocation << 4) + (LinkedTile.TY - Self.YLocation) * 6 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 16
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + ((n.TX - Self.XLocation) << 3), (Self.YLocation << 4) + ((n.TY - Self.YLocation) << 3) - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + ((LinkedTile.TX - Self.XLocation) << 3), (Self.YLocation << 4) + ((LinkedTile.TY - Self.YLocation) << 3) - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 18
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 10, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 10 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (LinkedTile.TX - Self.XLocation) * 10, (Self.YLocation << 4) + (LinkedTile.TY - Self.YLocation) * 10 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 20
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 12, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 12 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (LinkedTile.TX - Self.XLocation) * 12, (Self.YLocation << 4) + (LinkedTile.TY - Self.YLocation) * 12 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 22
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (n.TX - Self.XLocation) * 14, (Self.YLocation << 4) + (n.TY - Self.YLocation) * 14 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
+                    GFX.DrawImage(Sprites, (Self.XLocation << 4) + (LinkedTile.TX - Self.XLocation) * 14, (Self.YLocation << 4) + (LinkedTile.TY - Self.YLocation) * 14 - 8, New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 24
                     GFX.FillRectangle(Darkener, Me.ClientRectangle)
-                    Self.MoveTo(n)
+                    Self.MoveTo(LinkedTile)
                     GFX.DrawImage(Sprites, New Rectangle(Self.XLocation << 4, (Self.YLocation << 4) - 8, 16, 24), New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                 Case 25 'Preserve
                 Case 26

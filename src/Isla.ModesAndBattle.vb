@@ -567,29 +567,29 @@ Partial Public Class Isla
             RSCounter = RUNPROMPTSPEED
             ' Example: hero speeds 10 and 20 give 20 + 30 \ 5 = 26. With two heroes running, 26 /
             ' √2 ≈ 18.4 rounds to 18, so the roll is 0 to 17.
-            Dim EmInit As Integer = FastestGood + SummedHeroflees \ 5
-            Dim BmInit As Integer = FastestMon + SummedEnemflees \ 5
-            Dim T1 As Integer
-            Dim T2 As Integer
+            Dim HeroEscape As Integer = FastestGood + SummedHeroflees \ 5
+            Dim MonEscape As Integer = FastestMon + SummedEnemflees \ 5
+            Dim MonRoll As Integer
+            Dim HeroRoll As Integer
             If GoodRunning Then
                 ' The fleeing side's score is divided by the square root of its team size, so
                 ' larger groups escape less easily.
-                EmInit = Convert.ToInt32(EmInit / Math.Sqrt(GoodTeamSize))
-                T2 = Ri.Next(EmInit)
-                T1 = Ri.Next(BmInit)
+                HeroEscape = Convert.ToInt32(HeroEscape / Math.Sqrt(GoodTeamSize))
+                HeroRoll = Ri.Next(HeroEscape)
+                MonRoll = Ri.Next(MonEscape)
                 ' Ties fail, because the runner's roll must be strictly higher.
-                If T2 > T1 Then
+                If HeroRoll > MonRoll Then
                     RunningState = 1
                 Else
                     RunningState = 2
                 End If
-                Debug.WriteLine(T2.ToString & "/" & EmInit & " versus " & _
-                 T1.ToString & "/" & BmInit)
+                Debug.WriteLine(HeroRoll.ToString & "/" & HeroEscape & " versus " & _
+                 MonRoll.ToString & "/" & MonEscape)
             Else
-                BmInit = Convert.ToInt32(BmInit / Math.Sqrt(EnemyTeamSize))
-                T2 = Ri.Next(EmInit)
-                T1 = Ri.Next(BmInit)
-                If T1 > T2 Then
+                MonEscape = Convert.ToInt32(MonEscape / Math.Sqrt(EnemyTeamSize))
+                HeroRoll = Ri.Next(HeroEscape)
+                MonRoll = Ri.Next(MonEscape)
+                If MonRoll > HeroRoll Then
                     RunningState = 1
                 Else
                     RunningState = 2

@@ -299,7 +299,7 @@ Partial Public Class Isla
     Private Progress As Integer, Musicpos As Double
     ' Frame counters of FadeMap and the battle's closing screens, FadeMap's target tile
     Private FadeFramesPassed As Integer, VictoryFramesPassed As Integer, DefeatFramesPassed As Integer, ReturnFramesPassed As Integer
-    Private n As Island.TileBasisFormat.TileLocation
+    Private LinkedTile As Island.TileBasisFormat.TileLocation
     ' Width of the skill name shown, and a line's slope and intercept for skill animations
     Private TextLen As Single, SlopeIntercept As Double()
 
