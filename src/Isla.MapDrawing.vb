@@ -285,7 +285,7 @@ Partial Public Class Isla
                     PresentMap() 'Don't cheat by using the graphics card
                     GFX.DrawImage(Sprites, New Rectangle(Self.XLocation << 4, (Self.YLocation << 4) - 8, 16, 24), New Rectangle(Self.Data << 4, 24 * Convert.ToInt32(Self.Heading), 16, 24), GraphicsUnit.Pixel)
                     MyMode = Dispmode.MapScreen
-                    ' The first matching map and progress pair wins. The EventFlags flags keep the
+                    ' The first matching map and progress pair wins. The EventFlags bits keep the
                     ' events for maps 44 and 51 from starting again.
                     If Progress = 0 AndAlso MapID = 16 Then
                         ActiveEvent = 2
